@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 
 Public Class clsArchiver
-    Dim connAA As SqlConnection
-    Dim connAW As SqlConnection
+    Dim connAA As New SqlConnection
+    Dim connAW As New SqlConnection
     Dim sqlAMaintrans As SqlTransaction
     Dim sqlWMaintrans As SqlTransaction
     Dim sqlUncoTrans As SqlTransaction

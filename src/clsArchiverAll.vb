@@ -7,8 +7,8 @@ Imports System.data.sqlClient
 ''' abort or error.
 ''' </summary>
 Public Class clsArchiverAll
-    Private connAA As SqlConnection
-    Private connAW As SqlConnection
+    Private connAA As New SqlConnection
+    Private connAW As New SqlConnection
     Private sqlAMaintrans As SqlTransaction
     Private sqlWMaintrans As SqlTransaction
     Private sqlUncoTrans As SqlTransaction

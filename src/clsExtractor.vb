@@ -9,7 +9,7 @@ Public Class clsExtractor
     Friend nameZip As String
     Friend fMail As Boolean
 
-    Private _DelMoveList As fMain.DelMoveList
+    Private _DelMoveList As fMain.DelMoveList = AddressOf fMain.MoveListItem
 
     Private PassSubmit As String
     Private PassError As String
@@ -178,7 +178,7 @@ Public Class clsExtractor
 
                 em.Priority = MailPriority.Normal
 
-                Dim smtp As Object = New SmtpClient("10.225.96.55")
+                Dim smtp As Object = New SmtpClient(My.Settings.stSMTP)
                 smtp.UseDefaultCredentials = False
                 smtp.Credentials = New System.Net.NetworkCredential("SMTP_USER", "SMTP_PASSWORD")
                 smtp.Send(em)

@@ -11,10 +11,10 @@ Imports System.Net
 ''' written to WarehouseWatcherLog.
 ''' </summary>
 Public Class clsUploader
-    Private _DelTableNames As fMain.DelTableNames
-    Private _DelProgressBar As fMain.DelProgressBar
-    Private _DelStatus As fMain.DelStatus
-    Private _DelMoveDList As fMain.DelMoveDList
+    Private _DelTableNames As fMain.DelTableNames = AddressOf fMain.ChangeTableNames
+    Private _DelProgressBar As fMain.DelProgressBar = AddressOf fMain.ChangeProgress
+    Private _DelStatus As fMain.DelStatus = AddressOf fMain.ChangeStatus
+    Private _DelMoveDList As fMain.DelMoveDList = AddressOf fMain.MoveDListItem
     Friend bCommit As Boolean
     Friend fromThread As Boolean
     Friend uFS As Boolean
@@ -29,23 +29,23 @@ Public Class clsUploader
     Friend uVer As String
     Friend uFMail As Boolean
     Friend uEO As Boolean
-    Friend connToU As SqlConnection
+    Friend connToU As New SqlConnection
     Friend udbPass As String
     Public sqlUMaintrans As SqlTransaction
-    Public connAccOLE As OleDb.OleDbConnection
-    Public connAccADO As ADODB.Connection
+    Public connAccOLE As New OleDb.OleDbConnection
+    Public connAccADO As New ADODB.Connection
     Public theCTrans As SqlClient.SqlTransaction
 
     Private msg, sTime As String
     Private succU, succA As Boolean
     Private rsTables As ADODB.Recordset
-    Private daU As OleDb.OleDbDataAdapter
+    Private daU As New OleDb.OleDbDataAdapter
     Private daUSQL As SqlClient.SqlDataAdapter
-    Private dsU As DataSet
+    Private dsU As New DataSet
     Private uEMIS As String
     Private recordcounter As Integer
     Private tVar As Short
-    Private viewPkEMIS() As String
+    Private viewPkEMIS(0) As String
     Private overNewer As Boolean
     '
     Public Sub UploadIt()
@@ -1843,7 +1843,7 @@ quitIt:
 
                 zMail.Body = zMail.Body & "MESSAGES: " & Convert.ToChar(10) & Convert.ToChar(10) & mBody
                 zMail.Priority = MailPriority.Normal
-                Dim SmtpServer As New SmtpClient("203.0.113.10")
+                Dim SmtpServer As New SmtpClient(My.Settings.stSMTP)
                 SmtpServer.UseDefaultCredentials = False
                 SmtpServer.Credentials = New System.Net.NetworkCredential("EMIS", "<SMTP_PASSWORD>")
                 ' Any send failure is swallowed and does not change the upload result.

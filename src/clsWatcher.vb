@@ -2,8 +2,8 @@ Imports System.IO
 Imports System.Timers
 
 Public Class clsWatcher
-    Private connData As SqlClient.SqlConnection
-    Public cmdName As SqlClient.SqlCommand
+    Private connData As New SqlClient.SqlConnection(New SqlClient.SqlConnectionStringBuilder(SAMSL.ConnToString) With {.InitialCatalog = "data"}.ConnectionString)
+    Public cmdName As New SqlClient.SqlCommand("sp_SchoolInfo", connData)
     Friend fullDB, nameDB As String
     Friend Ren, Fix, Rep As Boolean
     Friend msg As String
@@ -11,8 +11,8 @@ Public Class clsWatcher
     Friend dbPass As String
     Private fDest, nn, dbEMIS, siName, siMail As String
     Private sameName As Boolean
-    Dim _DelMoveList As fMain.DelMoveList
-    Private compTime As System.Timers.Timer
+    Dim _DelMoveList As fMain.DelMoveList = AddressOf fMain.MoveListItem
+    Private compTime As New System.Timers.Timer
     Private iSec As Integer
     Private CRed As Boolean
     Sub ReComp()
@@ -325,7 +325,7 @@ Public Class clsWatcher
                         Dim errDir As String = fullDB.Substring(0, fullDB.LastIndexOf("\") + 1) & fldrErrors & "\"
                         msg &= "    -  Compact & Repair Timeout at " & cTime & " seconds, please try through Access." & vbCrLf
                         msg &= errDir & nameDB & vbCrLf
-                        _DelMoveList(False, False, nameDB)
+                        _DelMoveList(False, False, nameDB, nameDB)
                         MoveITinClass(fullDB, errDir & nameDB)
                     End If
 
@@ -450,7 +450,7 @@ Public Class clsWatcher
                 msg.Body &= "MESSAGES: " & Convert.ToChar(10) & Convert.ToChar(10) & mBody
                 msg.Priority = System.Net.Mail.MailPriority.Normal
 
-                Dim smtp As Object = New System.Net.Mail.SmtpClient("smtp.schools.example")
+                Dim smtp As Object = New System.Net.Mail.SmtpClient(My.Settings.stSMTP)
                 With smtp
                     .UseDefaultCredentials = False
                     .Credentials = New System.Net.NetworkCredential("EMIS", "SMTP_PASSWORD")

@@ -316,6 +316,7 @@ Partial Public Class fMain
     End Sub
 
     Private Sub btnExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExport.Click
+        dgReport.ExportToExcel()
     End Sub
 
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
@@ -528,13 +529,13 @@ Partial Public Class fMain
                         tmUpdate.Interval = ListTime * 1000
                         tmUpdate.Start()
                         stopIT = False
-                        switchWatchers(True)
+                        switchWatchers(True, True)
 
-                        colorize()
+                        colorize(True)
                         LockStuff()
 
                         createDirectories()
-                        checkErrorDirectories()
+                        checkErrorDirectories(True)
                     End If
                 Else
                     MessageBox.Show("Please select a Directory first.", "No Directory Selected!", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -138,11 +138,11 @@ Partial Public Class fMain
     End Sub
 
     ''' <summary>
-    ''' Checking sets rbFS, whose handler sets cbLorladex again with no further event. Unchecking
+    ''' Checking sets rbFS, whose handler sets cbFreestate again with no further event. Unchecking
     ''' sets rbOther, whose handler clears and hides the three procedure boxes.
     ''' </summary>
-    Private Sub cbLorladex_CheckedChanged(sender As Object, e As EventArgs) Handles cbLorladex.CheckedChanged
-        If cbLorladex.Checked Then
+    Private Sub cbLorladex_CheckedChanged(sender As Object, e As EventArgs) Handles cbFreestate.CheckedChanged
+        If cbFreestate.Checked Then
             rbFS.Checked = True
             cbFMail.Enabled = True
             cbEO.Enabled = True
@@ -245,7 +245,7 @@ Partial Public Class fMain
     ''' </summary>
     Private Sub rb_CheckedChanged(sender As Object, e As EventArgs) Handles rbOther.CheckedChanged, rbFS.CheckedChanged
         If rbFS.Checked Then
-            cbLorladex.Checked = True
+            cbFreestate.Checked = True
             If cbVW_LatestAll.Checked Then
                 cbSP_LatestAttC.Checked = True
                 cbSP_LatestAtt.Checked = True
@@ -259,7 +259,7 @@ Partial Public Class fMain
             cbSP_LatestAtt.Visible = True
             cbSP_LatestAttC.Visible = True
         Else
-            cbLorladex.Checked = False
+            cbFreestate.Checked = False
             cbSP_LatestAtt.Checked = False
             cbSP_LatestMarkC.Checked = False
             cbSP_LatestAttC.Checked = False
@@ -423,7 +423,7 @@ Partial Public Class fMain
         If i.Text.ToLower <> "none" Then
             Try
                 ' Errors while opening the folder are ignored.
-                System.Diagnostics.Process.Start("explorer.exe", i.Text)
+                System.Diagnostics.Process.Start("explorer.exe", i.Text.TrimEnd("\"c))
             Catch
             End Try
         End If
@@ -491,7 +491,7 @@ Partial Public Class fMain
             Else
                 ' Its handler also selects rbOther and clears cbFMail, cbEO and cbPause. The lines
                 ' below repeat that for when it was already unchecked.
-                cbLorladex.Checked = False
+                cbFreestate.Checked = False
                 cbRen.Checked = False
                 cbPause.Checked = False
                 cbPause.Enabled = False
@@ -566,10 +566,10 @@ Partial Public Class fMain
     End Sub
 
     Private Sub cbVW_LatestAll_CheckedChanged(sender As Object, e As EventArgs) Handles cbVW_LatestAll.CheckedChanged
-        ' The three procedure boxes are auto-checked only with cbLorladex on, but are enabled
+        ' The three procedure boxes are auto-checked only with cbFreestate on, but are enabled
         ' either way.
         If cbVW_LatestAll.Checked Then
-            If cbLorladex.Checked Then
+            If cbFreestate.Checked Then
                 cbSP_LatestMarkC.Checked = True
                 cbSP_LatestAtt.Checked = True
                 cbSP_LatestAttC.Checked = True

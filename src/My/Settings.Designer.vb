@@ -44,7 +44,7 @@ Namespace My
             End Get
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Month")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("13"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Month")> _
         Public Property stMonth() As Byte
             Get
                 Return CType(Me("stMonth"),Byte)
@@ -54,7 +54,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 1")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("None"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 1")> _
         Public Property stDir1() As String
             Get
                 Return CType(Me("stDir1"),String)
@@ -64,7 +64,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 3")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("None"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 3")> _
         Public Property stDir3() As String
             Get
                 Return CType(Me("stDir3"),String)
@@ -74,7 +74,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 4")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("None"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 4")> _
         Public Property stDir4() As String
             Get
                 Return CType(Me("stDir4"),String)
@@ -84,7 +84,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 5")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("None"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 5")> _
         Public Property stDir5() As String
             Get
                 Return CType(Me("stDir5"),String)
@@ -154,7 +154,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Max Simultanious Uploads")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("1"), Global.System.Configuration.SettingsDescriptionAttribute("Max Simultanious Uploads")> _
         Public Property stSimUpload() As Decimal
             Get
                 Return CType(Me("stSimUpload"),Decimal)
@@ -164,7 +164,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Max Upload/Archive Timeout Limit")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("30"), Global.System.Configuration.SettingsDescriptionAttribute("Max Upload/Archive Timeout Limit")> _
         Public Property stTimeOut() As Decimal
             Get
                 Return CType(Me("stTimeOut"),Decimal)
@@ -194,7 +194,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 2")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("None"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Directory 2")> _
         Public Property stDir2() As String
             Get
                 Return CType(Me("stDir2"),String)
@@ -214,7 +214,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.SettingsDescriptionAttribute("Upload Year")> _
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("1901"), Global.System.Configuration.SettingsDescriptionAttribute("Upload Year")> _
         Public Property stYear() As String
             Get
                 Return CType(Me("stYear"),String)
@@ -302,6 +302,13 @@ Namespace My
             Set(ByVal value As Boolean)
                 Me("stCBEO") = value
             End Set
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1"), Global.System.Configuration.SettingsDescriptionAttribute("SMTP Server for the watcher mails")> _
+        Public ReadOnly Property stSMTP() As String
+            Get
+                Return CType(Me("stSMTP"),String)
+            End Get
         End Property
     End Class
 End Namespace
