@@ -74,3 +74,11 @@ Public Interface ISession
     Function BulkInsert(table As String, columns As IList(Of String), rows As IList(Of Object())) As Long
     Sub Close()
 End Interface
+
+' Engine notes (additive): Engine.Configure reads --pg "<Npgsql connection string>" (or SQLSTUB_PG;
+' default Host=127.0.0.1;Username=sqlstub;Password=sqlstub;Database=sqlstub, created when missing),
+' --login name:password, repeatable (or SQLSTUB_LOGINS=name:pw,...; default sa:sa) and --data <data.sql>
+' (or SQLSTUB_DATA; else data.sql found beside the program or in a parent folder).
+' A procedure's results (RPC or EXEC in a batch) end with a StatementResult whose ReturnStatus is set
+' (Columns Nothing, RowCount -1). InTransaction turns False by itself when a statement fails with 1205
+' (deadlock) or 3960 (snapshot conflict): the transaction was rolled back. Database changes after USE.
