@@ -137,10 +137,12 @@ Public Class Login
                 ' error message.
                 If errorMessage.ToLower().Contains("an error has") Then
                     MsgBox("Please ensure that the Server name or IP Address is correct.", MsgBoxStyle.Information, "CALDEMEX_to_Lurits")
+                ElseIf errorMessage.ToLower().Contains("cannot open") Then
+                    ' A missing database's message also says "The login failed", so it is told
+                    ' apart first.
+                    MsgBox("Please ensure that Database name is correct.", MsgBoxStyle.Information, "CALDEMEX_to_Lurits")
                 ElseIf errorMessage.ToLower().Contains("login failed") Then
                     MsgBox("Please ensure that the User name and Password is correct.", MsgBoxStyle.Information, "CALDEMEX_to_Lurits")
-                ElseIf errorMessage.ToLower().Contains("cannot open") Then
-                    MsgBox("Please ensure that Database name is correct.", MsgBoxStyle.Information, "CALDEMEX_to_Lurits")
                 Else
                     MsgBox("Please ensure that information provided is correct" & ex.Message, MsgBoxStyle.Information, "CALDEMEX_to_Lurits")
                 End If
