@@ -69,9 +69,9 @@ Public Class Login
             connDistribution = "Server=" & SAMSL.Serverip & ";Database=distribution" & ";Connection Timeout=45;"
             connToArchived.ConnectionString = "Server=" & SAMSL.Serverip & ";Database=" & SAMSL.sArchiveDatabaseName & ";Connection Timeout=45;"
             If pSQLAuthentication.Enabled Then
-                connTo.ConnectionString = connTo.ConnectionString & "User ID=" & SAMSL.Susername & "; Password=" & SAMSL.Spassword & ";Trusted_Connection=False;"
+                connTo.ConnectionString = connTo.ConnectionString & "User ID=" & SAMSL.Susername & "; Password=" & SAMSL.Spassword & ";Trusted_Connection=False;Persist Security Info=True;"
                 connDistribution = connDistribution & "User ID=" & SAMSL.Susername & "; Password=" & SAMSL.Spassword & ";Trusted_Connection=False;"
-                connToArchived.ConnectionString = connToArchived.ConnectionString & "User ID=" & SAMSL.Susername & "; Password=" & SAMSL.Spassword & ";Trusted_Connection=False;"
+                connToArchived.ConnectionString = connToArchived.ConnectionString & "User ID=" & SAMSL.Susername & "; Password=" & SAMSL.Spassword & ";Trusted_Connection=False;Persist Security Info=True;"
             Else
                 connTo.ConnectionString = connTo.ConnectionString & "Trusted_Connection=True;"
                 connDistribution = connDistribution & "Trusted_Connection=True;"

@@ -242,11 +242,14 @@ Public Class clsWatcher
     End Function
     Private Sub WriteThread(ByVal msg As String, ByVal LogFileName As String, ByVal logPath As String)
         Try
-            Dim fs As New FileStream(logPath & LogFileName, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
-            Dim s As New StreamWriter(fs)
-            s.Write(msg)
-            s.WriteLine()
-            s.Close()
+            ' One writer at a time: watcher threads appending together would write over each other.
+            SyncLock GetType(clsWatcher)
+                Dim fs As New FileStream(logPath & LogFileName, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
+                Dim s As New StreamWriter(fs)
+                s.Write(msg)
+                s.WriteLine()
+                s.Close()
+            End SyncLock
         Catch ex As Exception
             ' A locked log is retried once under log2Name. The name check stops endless recursion.
             ' Other write errors are dropped.

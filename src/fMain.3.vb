@@ -105,7 +105,7 @@ Partial Public Class fMain
                 dgReport.Refresh()
                 ' This removes rows only. The columns stay, and Fill adds the new rows to the same
                 ' table.
-                ds.Tables("SchoolInfo").Clear()
+                ds.Tables("SchoolInfo")?.Clear()
                 Dim SQlCmd As New SqlClient.SqlCommand
                 SQlCmd.CommandText = "SELECT EmisCode,SchoolName,ImportDate FROM General_Info where ImportYear=@ImportYear" & " AND ImportMonth=@ImportMonth"
                 SQlCmd.Parameters.AddWithValue("@ImportYear", Tyear & "")
@@ -152,7 +152,7 @@ Partial Public Class fMain
                 connTo.Close()
                 connTo.ConnectionString = ConnToString
                 dgReport.Refresh()
-                ds.Tables("SchoolInfo").Clear()
+                ds.Tables("SchoolInfo")?.Clear()
                 Dim SqlCmd As New SqlClient.SqlCommand
                 SqlCmd.CommandText = "SELECT General_Info.EmisCode,General_Info.SchoolName,count(Learner_Info.LearnerId)as Number_of_Learners" & _
                 " FROM Learner_Info, General_Info where General_Info.EmisCode=Learner_Info.Emiscode AND Learner_Info.Status='C' AND Learner_Info.ImportYear=@ImportYear AND Learner_Info.ImportMonth=@ImportMonth" & _

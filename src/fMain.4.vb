@@ -36,6 +36,8 @@ Partial Public Class fMain
             ' TableSelected is reset first so that a value left over from an earlier click cannot
             ' let the import through.
             TableSelected = False
+            ' A stop left by the watcher (stopIT) is not meant for an import by hand.
+            stopIT = False
             CheckTableSelection(TableSelected)
             If TableSelected Then
                 If CheckValidDate() Then

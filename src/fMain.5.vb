@@ -38,7 +38,7 @@ Partial Public Class fMain
                             ' Names are stored relative to their directory, in the same form as
                             ' FileSystemWatcher e.Name, so scan results and watcher events can be
                             ' matched by text.
-                            Dim fileNameDB As String = fileName.Replace(lstDirs.Item(ti).Text, "")
+                            Dim fileNameDB As String = Path.GetFileName(fileName)
                             ' Zips are skipped if already uploaded, while databases are skipped if
                             ' already waiting in the destination.
                             If lvSource.FindItemWithText(fileNameDB) Is Nothing AndAlso lvUploaded.FindItemWithText(fileNameDB) Is Nothing Then
@@ -50,7 +50,7 @@ Partial Public Class fMain
                         For Each fileName In Directory.GetFiles(lstDirs.Item(ti).Text, "*.mdb", SearchOption.TopDirectoryOnly)
                             ' Names containing "_Temp" are never queued, here or in fswChanges.
                             If Not fileName.Contains("_Temp") Then
-                                Dim fileNameDB As String = fileName.Replace(lstDirs.Item(ti).Text, "")
+                                Dim fileNameDB As String = Path.GetFileName(fileName)
                                 If lvSource.FindItemWithText(fileNameDB) Is Nothing And lvDest.FindItemWithText(fileNameDB) Is Nothing Then
                                     lvSource.Items.Add(fileNameDB, ti + 1)
                                 End If

@@ -124,6 +124,7 @@ Partial Public Class fMain
             If connToArchived.State <> ConnectionState.Open Then connToArchived.Open()
             If connTo.State <> ConnectionState.Open Then connTo.Open()
 
+            dsWTF.Tables.Clear() : dsATF.Tables.Clear()
             Dim objArchiveUpdater = New clsArchiveUpdater
             objArchiveUpdater.updateArchive()
 

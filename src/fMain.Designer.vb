@@ -319,12 +319,10 @@ Partial Class fMain
         Me.ReportsToolStripMenuItem.Size = New System.Drawing.Size(59, 20)
         Me.ReportsToolStripMenuItem.Text = "&Reports"
         'SchoolsImportedThisMonthToolStripMenuItem
-        Me.SchoolsImportedThisMonthToolStripMenuItem.Enabled = False
         Me.SchoolsImportedThisMonthToolStripMenuItem.Name = "SchoolsImportedThisMonthToolStripMenuItem"
         Me.SchoolsImportedThisMonthToolStripMenuItem.Size = New System.Drawing.Size(233, 22)
         Me.SchoolsImportedThisMonthToolStripMenuItem.Text = "&Schools Imported this Month"
         'NumberOfToolStripMenuItem
-        Me.NumberOfToolStripMenuItem.Enabled = False
         Me.NumberOfToolStripMenuItem.Name = "NumberOfToolStripMenuItem"
         Me.NumberOfToolStripMenuItem.Size = New System.Drawing.Size(233, 22)
         Me.NumberOfToolStripMenuItem.Text = "&Number of Learner per School"

@@ -283,7 +283,7 @@ Module modSQL
             & "[EMail] [nvarchar](30) NOT NULL, " _
             & "[DC] [nvarchar](4) NOT NULL, " _
             & "[Active] [bit] NOT NULL, " _
-            & "[Trainer] [bit] NOT NULL"
+            & "[Trainer] [bit] NOT NULL)"
     End Function
 
     ''' <summary>

@@ -44,7 +44,10 @@ Public Module Db
     Public Function NewWarehouse(prefix As String) As String
         Dim name = NewDatabase(prefix)
         Exec(name, "CREATE TABLE WarehouseUploadVersion ([Version] nvarchar(10))")
-        Exec(name, "INSERT INTO WarehouseUploadVersion VALUES (@p0)", UI.Ask(Function() Forms.Login.lVersion.Text))
+        Exec(name, "INSERT INTO WarehouseUploadVersion VALUES (@p0)", UI.Ask(Function()
+                                                                                    Forms.Login.Show() ' Login_Load sets the version text
+                                                                                    Return Forms.Login.lVersion.Text
+                                                                                End Function))
         Return name
     End Function
 
@@ -55,7 +58,10 @@ Public Module Db
                    If Forms.m_fMain IsNot Nothing Then Forms.fMain.Hide() : Forms.fMain = Nothing
                    CaltaTra.modMultiDir.lstDirs.Clear() : CaltaTra.modMultiDir.lstFSWs.Clear()
                    CaltaTra.modLURITS.connTo.Close() : CaltaTra.modLURITS.connToArchived.Close()
+                   CaltaTra.modWatcher.dsWTF.Tables.Clear() : CaltaTra.modWatcher.dsATF.Tables.Clear() : CaltaTra.modWatcher.dtLatestImport.Reset()
                End Sub)
+        ' Each test's databases keep pooled sessions (one PostgreSQL session each) until closed here.
+        System.Data.SqlClient.SqlConnection.ClearAllPools()
     End Sub
 
     ''' <summary>Fills the Login form and presses Continue (SQL Server authentication).</summary>

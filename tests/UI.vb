@@ -12,6 +12,8 @@ Public Module UI
     Private ReadOnly answers As New Queue(Of DialogResult)
     ''' <summary>Called with each other modal form that opens; returns True once it has handled it.</summary>
     Public OnDialog As Func(Of Form, Boolean)
+    ''' <summary>Milliseconds a message box stays open before it is answered, as a user reads it.</summary>
+    Public AnswerDelay As Integer
     Private WithEvents tick As System.Windows.Forms.Timer
 
     Private Sub Start()
@@ -77,6 +79,7 @@ Public Module UI
             If f.GetType.Name = "MessageBoxForm" Then
                 Dim text = CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                 Messages.Add(f.Text & ": " & text)
+                Thread.Sleep(AnswerDelay)
                 SyncLock answers
                     f.DialogResult = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
                 End SyncLock

@@ -652,6 +652,7 @@ Public Class Session
                 While j < b AndAlso Not t(j).Iz("AS") : j += 1 : End While
                 If j >= b - 1 Then Throw Syntax(t(b - 1).T)
                 Dim prms = If(j > i, x.Src.Substring(t(i).P, t(j - 1).E - t(i).P), "")
+                CheckBody(x.Src.Substring(t(j + 1).P, t(b - 1).E - t(j + 1).P), prms)
                 AddObj(sch, nm, "P", Nothing, prms, x.Src.Substring(t(j + 1).P, t(b - 1).E - t(j + 1).P))
             Case "DROP TABLE", "DROP VIEW", "DROP PROCEDURE"
                 Dim ty = If(what = "TABLE", "U", If(what = "VIEW", "V", "P"))
@@ -669,6 +670,21 @@ Public Class Session
         End Select
         Return New StatementResult
     End Function
+
+    ''' <summary>CREATE PROCEDURE binds its queries as SQL Server does: a missing column of an existing table or
+    ''' view is error 207; a missing table waits until the procedure runs (deferred name resolution).</summary>
+    Private Sub CheckBody(body As String, prms As String)
+        Dim p As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase), bt = Lex(body), e = bt.Count, a = 0, f = fmtOnly
+        For Each k In Lex(prms).Where(Function(z) z.K = "v"c) : p(k.T) = DBNull.Value : Next
+        If e > 1 AndAlso bt(0).Iz("BEGIN") AndAlso bt(e - 1).Iz("END") Then a = 1 : e -= 1
+        fmtOnly = True
+        Try
+            Batch(body, bt, a, e, p, False)
+        Catch ex As SqlServerException When ex.Number <> 207
+        Finally
+            fmtOnly = f
+        End Try
+    End Sub
 
     Private Function AddObj(sch As String, nm As String, type As String, parent As String, prms As String, body As String) As Integer
         Return CInt(Row1("INSERT INTO sys.objs(db, lname, name, type, parent, params, body) VALUES ($1,$2,$3,$4,$5,$6,$7) RETURNING object_id",
