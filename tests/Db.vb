@@ -55,7 +55,11 @@ Public Module Db
     ''' start of the program finds them, so the next sign-in loads the window anew.</summary>
     Public Sub FreshMain()
         UI.Run(Sub()
-                   If Forms.m_fMain IsNot Nothing Then Forms.fMain.Hide() : Forms.fMain = Nothing
+                   If Forms.m_fMain IsNot Nothing Then
+                       Dim m = Forms.fMain ' its folder watchers each hold an inotify instance
+                       For Each w In {m.fsw1, m.fsw2, m.fsw3, m.fsw4, m.fsw5} : w.Dispose() : Next
+                       m.Hide() : Forms.fMain = Nothing
+                   End If
                    CaltaTra.modMultiDir.lstDirs.Clear() : CaltaTra.modMultiDir.lstFSWs.Clear()
                    CaltaTra.modLURITS.connTo.Close() : CaltaTra.modLURITS.connToArchived.Close()
                    CaltaTra.modWatcher.dsWTF.Tables.Clear() : CaltaTra.modWatcher.dsATF.Tables.Clear() : CaltaTra.modWatcher.dtLatestImport.Reset()

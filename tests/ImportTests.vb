@@ -1,5 +1,3 @@
-Imports CaltaTra.My.MyProject
-
 ''' <summary>M1 Transfer Data and M5 Create Procedures, on warehouses the program makes (Add Tables: Dynamic, Create Procedures).</summary>
 Public Class ImportTests
     Friend Const Emis As String = "500123456", Done As String = "Database Transfer: Transfer is done"

@@ -1,3 +1,5 @@
+Imports System.Diagnostics
+Imports System.Drawing
 Imports System.Reflection
 Imports CaltaTra.My.MyProject
 
@@ -21,7 +23,7 @@ Public Class LogTests
             Next
         End If
         Db.SignIn(wh)
-        Dim f = Forms.fMain
+        Dim f = UI.Ask(Function() Forms.fMain)
         If first Then
             UI.Run(Sub()
                        f.GetType.GetMethod("CreateLogTables", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {CaltaTra.modLURITS.connTo})
@@ -144,7 +146,6 @@ Public Class LogTests
         File.Delete(Path.Combine(dir, "FRAG.txt"))
         Dim f = Main()
         UI.Run(Sub()
-                   CaltaTra.modWatcher.dsWTF.Tables.Clear()
                    UI.Click(f.btnDelFrag)
                End Sub)
         Assert.Equal({"Ok: Done!"}, UI.Messages)
@@ -152,5 +153,74 @@ Public Class LogTests
                       " T.EmisCode = LIAN.EMISCode AND T.ImportMonth = LIAN.ImportMonth AND T.ImportYear = LIAN.ImportYear" & vbLf & " WHERE        (LIAN.EMISCode IS NULL) or T.ImportYear <> '2016'" & vbLf & "GO" & vbLf & vbLf
         Assert.Equal("USE [ReportingCALDEMEX_EMIS_Warehouse_2016]" & vbLf & "GO" & vbLf & vbLf & del("General_Info") & del("Learner_Info"),
                      File.ReadAllText(Path.Combine(dir, "FRAG.txt")).Replace(vbCrLf, vbLf))
+    End Sub
+
+    Private Shared Function Xdo(args As String) As String
+        Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim o = p.StandardOutput.ReadToEnd() : p.WaitForExit() : Return o.Trim
+        End Using
+    End Function
+
+    ''' <summary>The first visible window whose name matches, other than the test's own, within 20 s.</summary>
+    Private Shared own As String()
+    Private Shared Function Window(name As String) As String
+        For i = 1 To 40
+            Dim w = Xdo("search --onlyvisible --name " & name).Split(ControlChars.Lf).Except(own).FirstOrDefault
+            If w IsNot Nothing Then Return w
+            Threading.Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(name & " own=" & String.Join(",", own) & " now=" & Xdo("search --onlyvisible --name " & name) & " all=" & Xdo("search --name " & name) & " cfg=" & File.ReadAllText(Directory.GetFiles(School.TempDir("x") & "/..", "user.config", SearchOption.AllDirectories)(0)))
+    End Function
+
+    ''' <summary>Where the centre of r (c's client area by default) sits in c's form window, frame included.</summary>
+    Private Shared Function Spot(c As Control, Optional r As Rectangle = Nothing) As String
+        If r.IsEmpty Then r = c.ClientRectangle
+        Dim p = c.PointToScreen(New Point(r.X + r.Width \ 2, r.Y + r.Height \ 2)), f = c.FindForm
+        Return (p.X - f.Left) & " " & (p.Y - f.Top)
+    End Function
+
+    <Fact>
+    Public Sub ExitWithARunningWatcherAsksFirstThenSavesTheSettingsAndEnds()
+        Dim f = Main()
+        Dim spots = UI.Ask(Function()
+                               Dim r = {Spot(f.Controls.Find("btnStartDir", True)(0)), Spot(f.Controls.Find("btnExit", True)(0)), Spot(f.FileToolStripMenuItem.Owner, f.FileToolStripMenuItem.Bounds)}
+                               f.Hide() ' out of the way of the pointer, which X's focus follows
+                               Return r
+                           End Function)
+        Dim home = School.TempDir("exit"), watched = Path.Combine(home, Globalization.CultureInfo.InvariantCulture.DateTimeFormat.GetMonthName(Now.Month) & Now.Year)
+        Directory.CreateDirectory(watched)
+        ' The user settings of the last run, where Mono's settings provider keeps them for CaltaTra.exe.
+        Dim exe = GetType(CaltaTra.Login).Assembly
+        Dim hash = String.Concat(Security.Cryptography.SHA1.Create.ComputeHash(System.Text.Encoding.UTF8.GetBytes(exe.EscapedCodeBase)).Select(Function(b) b.ToString("x2")))
+        Dim cfg = Path.Combine(home, "CaltaTra", "CaltaTra.exe_Url_" & hash, "user.config")
+        Directory.CreateDirectory(Path.GetDirectoryName(cfg))
+        Dim seed = {"stlServer", Db.Server, "stlDB", wh, "stlSQLUser", Db.User, "stlArch", "False", "stlSQL", "True", "stDir1", watched, "stYear", Now.Year.ToString, "stMonth", (Now.Month - 1).ToString}
+        File.WriteAllText(cfg, "<configuration><userSettings><CaltaTra.My.MySettings>" & String.Concat(Enumerable.Range(0, 8).Select(Function(i) "<setting name=""" & seed(2 * i) & """ serializeAs=""String""><value>" & seed(2 * i + 1) & "</value></setting>")) & "</CaltaTra.My.MySettings></userSettings></configuration>")
+        Dim seeded = File.GetLastWriteTimeUtc(cfg)
+        Dim psi As New ProcessStartInfo("mono", """" & exe.Location & """") With {.UseShellExecute = False, .WorkingDirectory = Path.GetDirectoryName(exe.Location)}
+        psi.EnvironmentVariables("MONO_IOMAP") = "all" : psi.EnvironmentVariables("XDG_DATA_HOME") = home
+        Process.Start("import", "-window root /tmp/m12/d0.png").WaitForExit() 'DBG
+        own = Xdo("search --onlyvisible --name .").Split(ControlChars.Lf)
+        Using p = Process.Start(psi)
+            Try
+                Xdo("mousemove --window " & Window("^Login$") & " 300 300 sleep 1 type " & Db.Password)
+                Process.Start("import", "-window root /tmp/m12/d1.png").WaitForExit() 'DBG
+                Xdo("key Return")
+                Dim m = Window("^SA-CaltaTra$")
+                Threading.Thread.Sleep(1500)
+                Xdo("mousemove --window " & m & " " & spots(0) & " click 1 sleep 1 mousemove --window " & m & " " & spots(1) & " click 1") ' Start, then Exit
+                Window("sure") : Xdo("key Escape") ' No: the watcher runs on, so the menu's Exit asks again
+                Xdo("sleep 1 mousemove --window " & m & " " & spots(2) & " click 1 sleep 0.5 key Down Return")
+                Window("sure") : Xdo("key Tab Return") ' Yes
+                Assert.True(p.WaitForExit(40000))
+                Assert.Equal(0, p.ExitCode)
+            Finally
+                Process.Start("import", "-window root /tmp/m12/fail.png").WaitForExit() 'DBG
+                If Not p.HasExited Then p.Kill()
+            End Try
+        End Using
+        Assert.True(File.GetLastWriteTimeUtc(cfg) > seeded)
+        Dim saved = File.ReadAllText(cfg)
+        Assert.All({"stDir2", watched, wh}, Sub(x) Assert.Contains(x, saved))
     End Sub
 End Class

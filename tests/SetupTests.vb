@@ -47,6 +47,7 @@ Public Class SetupTests
                        UI.Click(l.btnReset)
                    End Sub, answer)
             Assert.Equal({"Restore Defaults: Do you want to Reset your User Settings to their Default Values?"}, UI.Messages)
+            If answer = DialogResult.No Then s.Reload() : Assert.Equal("srvX", s.stlServer) : Assert.False(s.stlArch)
         Next
         s.Reload()
         Assert.True(String.IsNullOrEmpty(s.stlServer) AndAlso String.IsNullOrEmpty(s.stlDB))
