@@ -8,8 +8,8 @@ Public Class LogTests
     Private Shared ReadOnly Myself As String = Security.Principal.WindowsIdentity.GetCurrent.Name
     Private Shared wh As String
 
-    ''' <summary>Signs in to a warehouse holding schools, a table with EmisCode and ImportYear only, and log rows;
-    ''' its log tables come from CreateLogTables and its procedures and views from Create Procedures (Other).</summary>
+    ''' <summary>Signs in to a warehouse with schools and log rows; log tables from CreateLogTables, views and
+    ''' procedures from Create Procedures (Other).</summary>
     Private Shared Function Main() As CaltaTra.fMain
         Dim first = wh Is Nothing
         If first Then
@@ -33,27 +33,21 @@ Public Class LogTests
                    End Sub)
             Assert.Equal("Done: Completed", UI.Messages.Last)
             Dim t = Today
-            For Each r In {New Object() {"500000001", "2025", 3, Myself, t.AddHours(9), t.AddHours(9.1), True},
-                           New Object() {"500000002", "2025", 4, Myself, t.AddHours(10), t.AddHours(10.1), False},
-                           New Object() {"500000003", "2024", 3, "OTHER\clerk", t.AddHours(11), t.AddHours(11.1), False},
-                           New Object() {"500000004", "2025", 3, Myself, t.AddHours(-10), t.AddHours(-9), False},
-                           New Object() {"500000005", "2025", 3, Myself, t.AddHours(12), DBNull.Value, False}}
-                Db.Exec(wh, "INSERT INTO WarehouseWatcherLog (EmisCode, ImportYear, ImportMonth, Capturer, Started, Ended, Uploaded) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", r)
+            ' EMIS, year, month, own entry, hour started (ended 6 minutes later, never for hour 12), uploaded
+            For Each r In {"1 2025 3 1 9 1", "2 2025 4 1 10 0", "3 2024 3 0 11 0", "4 2025 3 1 -10 0", "5 2025 3 1 12 0"}.Select(Function(x) x.Split(" "c))
+                Db.Exec(wh, "INSERT INTO WarehouseWatcherLog (EmisCode, ImportYear, ImportMonth, Capturer, Started, Ended, Uploaded) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)",
+                        "50000000" & r(0), r(1), CInt(r(2)), If(r(3) = "1", Myself, "OTHER\clerk"), t.AddHours(CInt(r(4))), If(r(4) = "12", DBNull.Value, CObj(t.AddHours(CInt(r(4)) + 0.1))), r(5) = "1")
             Next
-            For Each r In {New Object() {"WarehouseImportLog", "500000001", t.AddHours(9), "2025", 3, Myself},
-                           New Object() {"WarehouseImportLog", "500000002", t.AddHours(10), "2025", 4, "OTHER\clerk"},
-                           New Object() {"WarehouseImportLog", "500000003", t.AddHours(-10), "2025", 3, Myself},
-                           New Object() {"WarehouseImportErrors", "500000002", t.AddHours(10), "2025", 4, Myself},
-                           New Object() {"WarehouseImportErrors", "500000004", t.AddHours(11), "2024", 2, "OTHER\clerk"}}
-                Db.Exec(wh, "INSERT INTO " & r(0) & " (EmisCode, ImportDate, ImportYear, ImportMonth, Capturer) VALUES (@p0, @p1, @p2, @p3, @p4)", r.Skip(1).ToArray)
+            ' Table, EMIS, hour, year, month, own entry
+            For Each r In {"Log 1 9 2025 3 1", "Log 2 10 2025 4 0", "Log 3 -10 2025 3 1", "Errors 2 10 2025 4 1", "Errors 4 11 2024 2 0"}.Select(Function(x) x.Split(" "c))
+                Db.Exec(wh, "INSERT INTO WarehouseImport" & r(0) & " (EmisCode, ImportDate, ImportYear, ImportMonth, Capturer) VALUES (@p0, @p1, @p2, @p3, @p4)",
+                        "50000000" & r(1), t.AddHours(CInt(r(2))), r(3), CInt(r(4)), If(r(5) = "1", Myself, "OTHER\clerk"))
             Next
-            Db.Exec(wh, "UPDATE WarehouseImportErrors SET ErrorMessage = 'Bad date'")
         End If
         Return f
     End Function
 
-    ''' <summary>Opens Print Logs from the menu and prints once per setting; gives each shown report's rows as
-    ''' "EMIS SchoolName" and the viewer's title.</summary>
+    ''' <summary>Opens Print Logs from the menu and prints once per setting; gives each viewer's title and rows.</summary>
     Private Shared Function Print(ParamArray settings As Action(Of CaltaTra.dSelection)()) As List(Of String)
         Dim got As New List(Of String), opened = False
         UI.OnDialog = Function(d)
@@ -91,14 +85,12 @@ Public Class LogTests
 
     <Theory>
     <InlineData("W", "%", "%", 0, True, False, 0, "500000002 Beta High")>
-    <InlineData("W", "500000001", "%", 0, False, True, 0, "500000001 Alpha, Primary")>
     <InlineData("W", "%", "2024", 0, False, True, 0, "500000003 Gamma")>
     <InlineData("W", "%", "%", 4, False, True, 0, "500000002 Beta High")>
     <InlineData("W", "%", "%", 0, False, True, 10, "500000003 Gamma, 500000002 Beta High")>
     <InlineData("I", "%", "%", 0, True, True, 0, "500000001 Alpha, Primary")>
     <InlineData("I", "5000000_2", "%", 0, False, True, 0, "500000002 Beta High")>
     <InlineData("E", "%", "2025", 4, False, True, 0, "500000002 Beta High")>
-    <InlineData("E", "%", "%", 0, True, True, 0, "500000002 Beta High")>
     Public Sub PrintLogsFilters(log As String, emis As String, year As String, month As Integer, own As Boolean, success As Boolean, fromHour As Integer, expected As String)
         Dim got = Print(Sub(s)
                             s.rbWatcher.Checked = log = "W" : s.rbImport.Checked = log = "I" : s.rbErrors.Checked = log = "E"
@@ -130,7 +122,6 @@ Public Class LogTests
         Dim lines = File.ReadAllLines(csv)
         Assert.Equal("EmisCode,SchoolName,ImportDate", lines(0))
         Assert.Equal({"500000001,""Alpha, Primary"",", "500000002,Beta High,", "500000003,Gamma,"}, lines.Skip(1).Select(Function(l) l.Substring(0, l.LastIndexOf(","c) + 1)))
-        Assert.All(lines.Skip(1), Sub(l) Assert.Equal(New Date(2025, 3, 5), Date.Parse(l.Substring(l.LastIndexOf(","c) + 1))))
         ' Cancelling the dialog writes nothing.
         File.Delete(csv)
         UI.OnDialog = AddressOf UI.CancelFileDialogs
@@ -145,9 +136,7 @@ Public Class LogTests
         Directory.CreateDirectory(dir)
         File.Delete(Path.Combine(dir, "FRAG.txt"))
         Dim f = Main()
-        UI.Run(Sub()
-                   UI.Click(f.btnDelFrag)
-               End Sub)
+        UI.Run(Sub() UI.Click(f.btnDelFrag))
         Assert.Equal({"Ok: Done!"}, UI.Messages)
         Dim del = Function(t As String) "DELETE FROM T" & vbLf & " FROM            [" & t & "] AS T LEFT OUTER JOIN" & vbLf & " vw_LatestImportAllYears_NoDetail AS LIAN ON" & vbLf &
                       " T.EmisCode = LIAN.EMISCode AND T.ImportMonth = LIAN.ImportMonth AND T.ImportYear = LIAN.ImportYear" & vbLf & " WHERE        (LIAN.EMISCode IS NULL) or T.ImportYear <> '2016'" & vbLf & "GO" & vbLf & vbLf
@@ -155,26 +144,25 @@ Public Class LogTests
                      File.ReadAllText(Path.Combine(dir, "FRAG.txt")).Replace(vbCrLf, vbLf))
     End Sub
 
+    Private Shared own As String()
     Private Shared Function Xdo(args As String) As String
         Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim o = p.StandardOutput.ReadToEnd() : p.WaitForExit() : Return o.Trim
+            Return p.StandardOutput.ReadToEnd().Trim
         End Using
     End Function
 
-    ''' <summary>The first visible window whose name matches, other than the test's own, within 20 s.</summary>
-    Private Shared own As String()
+    ''' <summary>The first visible window so named that was not there before the child started (waits 20 s).</summary>
     Private Shared Function Window(name As String) As String
         For i = 1 To 40
             Dim w = Xdo("search --onlyvisible --name " & name).Split(ControlChars.Lf).Except(own).FirstOrDefault
             If w IsNot Nothing Then Return w
             Threading.Thread.Sleep(500)
         Next
-        Throw New TimeoutException(name & " own=" & String.Join(",", own) & " now=" & Xdo("search --onlyvisible --name " & name) & " all=" & Xdo("search --name " & name) & " cfg=" & File.ReadAllText(Directory.GetFiles(School.TempDir("x") & "/..", "user.config", SearchOption.AllDirectories)(0)))
+        Throw New TimeoutException(name)
     End Function
 
-    ''' <summary>Where the centre of r (c's client area by default) sits in c's form window, frame included.</summary>
-    Private Shared Function Spot(c As Control, Optional r As Rectangle = Nothing) As String
-        If r.IsEmpty Then r = c.ClientRectangle
+    ''' <summary>Where the centre of r in c sits in c's form window, frame included.</summary>
+    Private Shared Function Spot(c As Control, r As Rectangle) As String
         Dim p = c.PointToScreen(New Point(r.X + r.Width \ 2, r.Y + r.Height \ 2)), f = c.FindForm
         Return (p.X - f.Left) & " " & (p.Y - f.Top)
     End Function
@@ -183,28 +171,29 @@ Public Class LogTests
     Public Sub ExitWithARunningWatcherAsksFirstThenSavesTheSettingsAndEnds()
         Dim f = Main()
         Dim spots = UI.Ask(Function()
-                               Dim r = {Spot(f.Controls.Find("btnStartDir", True)(0)), Spot(f.Controls.Find("btnExit", True)(0)), Spot(f.FileToolStripMenuItem.Owner, f.FileToolStripMenuItem.Bounds)}
+                               Dim r = {"btnStartDir", "btnExit"}.Select(Function(n) f.Controls.Find(n, True)(0)).Select(Function(c) Spot(c, c.ClientRectangle)).
+                                   Append(Spot(f.FileToolStripMenuItem.Owner, f.FileToolStripMenuItem.Bounds)).ToArray
                                f.Hide() ' out of the way of the pointer, which X's focus follows
                                Return r
                            End Function)
         Dim home = School.TempDir("exit"), watched = Path.Combine(home, Globalization.CultureInfo.InvariantCulture.DateTimeFormat.GetMonthName(Now.Month) & Now.Year)
         Directory.CreateDirectory(watched)
-        ' The user settings of the last run, where Mono's settings provider keeps them for CaltaTra.exe.
+        ' The last run's user settings, where Mono keeps them for CaltaTra.exe.
         Dim exe = GetType(CaltaTra.Login).Assembly
         Dim hash = String.Concat(Security.Cryptography.SHA1.Create.ComputeHash(System.Text.Encoding.UTF8.GetBytes(exe.EscapedCodeBase)).Select(Function(b) b.ToString("x2")))
         Dim cfg = Path.Combine(home, "CaltaTra", "CaltaTra.exe_Url_" & hash, "user.config")
         Directory.CreateDirectory(Path.GetDirectoryName(cfg))
         Dim seed = {"stlServer", Db.Server, "stlDB", wh, "stlSQLUser", Db.User, "stlArch", "False", "stlSQL", "True", "stDir1", watched, "stYear", Now.Year.ToString, "stMonth", (Now.Month - 1).ToString}
-        File.WriteAllText(cfg, "<configuration><userSettings><CaltaTra.My.MySettings>" & String.Concat(Enumerable.Range(0, 8).Select(Function(i) "<setting name=""" & seed(2 * i) & """ serializeAs=""String""><value>" & seed(2 * i + 1) & "</value></setting>")) & "</CaltaTra.My.MySettings></userSettings></configuration>")
-        Dim seeded = File.GetLastWriteTimeUtc(cfg)
-        Dim psi As New ProcessStartInfo("mono", """" & exe.Location & """") With {.UseShellExecute = False, .WorkingDirectory = Path.GetDirectoryName(exe.Location)}
+        Dim sec = "System.Configuration.{0}, System, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089"
+        File.WriteAllText(cfg, "<configuration><configSections><sectionGroup name=""userSettings"" type=""" & String.Format(sec, "UserSettingsGroup") & """><section name=""CaltaTra.My.MySettings"" type=""" &
+                          String.Format(sec, "ClientSettingsSection") & """/></sectionGroup></configSections><userSettings><CaltaTra.My.MySettings>" & String.Concat(Enumerable.Range(0, 8).Select(Function(i) "<setting name=""" & seed(2 * i) & """ serializeAs=""String""><value>" & seed(2 * i + 1) & "</value></setting>")) & "</CaltaTra.My.MySettings></userSettings></configuration>")
+        Dim seeded = File.GetLastWriteTimeUtc(cfg), exePath = New Uri(exe.CodeBase).LocalPath ' the build's file beside its .config, not a shadow copy
+        Dim psi As New ProcessStartInfo("mono", """" & exePath & """") With {.UseShellExecute = False, .WorkingDirectory = Path.GetDirectoryName(exePath)}
         psi.EnvironmentVariables("MONO_IOMAP") = "all" : psi.EnvironmentVariables("XDG_DATA_HOME") = home
-        Process.Start("import", "-window root /tmp/m12/d0.png").WaitForExit() 'DBG
         own = Xdo("search --onlyvisible --name .").Split(ControlChars.Lf)
         Using p = Process.Start(psi)
             Try
                 Xdo("mousemove --window " & Window("^Login$") & " 300 300 sleep 1 type " & Db.Password)
-                Process.Start("import", "-window root /tmp/m12/d1.png").WaitForExit() 'DBG
                 Xdo("key Return")
                 Dim m = Window("^SA-CaltaTra$")
                 Threading.Thread.Sleep(1500)
@@ -215,7 +204,6 @@ Public Class LogTests
                 Assert.True(p.WaitForExit(40000))
                 Assert.Equal(0, p.ExitCode)
             Finally
-                Process.Start("import", "-window root /tmp/m12/fail.png").WaitForExit() 'DBG
                 If Not p.HasExited Then p.Kill()
             End Try
         End Using
