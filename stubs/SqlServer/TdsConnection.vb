@@ -268,7 +268,6 @@ Friend Class TdsConnection
     Private Sub Bulk(m As Byte(), w As TdsWriter)
         Try
             If bulkTable Is Nothing Then Throw New SqlServerException(4804, "While reading current row from host, a premature end-of-message was encountered--an incoming data stream was interrupted when the server expected to see more data.")
-            If Not IO.File.Exists("/tmp/tdstest/bulk.bin") Then IO.File.WriteAllBytes("/tmp/tdstest/bulk.bin", m) 'DEBUG
             Dim r As New TdsReader(m), types As New List(Of TdsType), names As New List(Of String), rows As New List(Of Object())
             Do While r.Left > 0
                 Select Case r.U8()
