@@ -202,6 +202,8 @@ Partial Public Class fMain
                 If cbVW_LatestAll.Checked Then
                     procedureCommand.CommandText = vw_LatestImportAllYears(True)
                     If ReplaceSPView(True, "vw_LatestImportAllYears") Then procedureCommand.ExecuteNonQuery()
+                    procedureCommand.CommandText = vw_LatestImportNoDetail()
+                    If ReplaceSPView(True, "vw_LatestImportAllYears_NoDetail") Then procedureCommand.ExecuteNonQuery()
                 End If
 
                 If cbSP_LatestMarkC.Checked Then

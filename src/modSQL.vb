@@ -135,7 +135,7 @@ Module modSQL
                 " COALESCE(T1.EmailAlt,'') as EmailAlt, T1.SMD, T1.HealthFacility, T1.Section1, T1.Municipal, " & _
                 " FSDist.NAME as MunicipalName, T1.LAT, T1.LONG, " & _
                 " COALESCE(CircMan.Title,'') + ' ' + COALESCE(CircMan.Initials,'') + ' ' + COALESCE(CircMan.Surname,'') as CircuitManagerName, " & _
-                " NormsStandards.Quintiles, T1.Section1, T1.Municipal, FSDist.NAME as MunicipalName, T1.LAT, T1.LONG, " & _
+                " NormsStandards.Quintiles, " & _
                 " CASE WHEN T1.Municipal BETWEEN 191 AND 193 AND  T1.District5 = 'DC19' THEN 'BHM' WHEN T1.District5 = 'DC19' THEN 'PHT' ELSE '' END AS SubDC " & _
                 " FROM data.dbo.[5Districts] AS T2 INNER JOIN data.dbo.[96Address] AS T1 ON T1.District5 = T2.DC " & _
                 " Left Join data.dbo.SMD as CircMan on T1.SMD = CircMan.SMD_no and T1.DataYear = CircMan.DataYear and T1.District5 = CircMan.District5 " & _
@@ -143,8 +143,7 @@ Module modSQL
                 " Left Join data.dbo.[Norms&StandardsSchoolFundingTable] as NormsStandards on T1.Computer = NormsStandards.EMIS and t1.DataYear = NormsStandards.DataYear " & _
                 " Left JOIN dbo.General_Info ON ((T1.Computer = dbo.General_Info.EmisCode) AND (CAST(dbo.General_Info.ImportYear AS int) * 100 + dbo.General_Info.ImportMonth = " & _
                 "(SELECT     MAX(CAST(ImportYear AS int) * 100 + ImportMonth) AS Latest FROM          dbo.General_Info AS GI WHERE      (EmisCode = T1.Computer) AND (District5 = T2.DC) GROUP BY EmisCode))) " & _
-                "WHERE     ((T1.DataYear = YEAR(GETDATE())) AND (T1.Closed IS NULL) AND (T1.Closed_EMIS IS NULL) AND (T1.[n/f] IS NULL) AND ([Type of School:] = N'Farm' OR [Type of School:] = N'Public' OR [Type of School:] = N'Hospital' OR [Type of School:] = N'Independent')) ORDER BY T2.DC, SchoolName " & vbCrLf & _
-                 vw_LatestImportNoDetail()
+                "WHERE     ((T1.DataYear = YEAR(GETDATE())) AND (T1.Closed IS NULL) AND (T1.Closed_EMIS IS NULL) AND (T1.[n/f] IS NULL) AND ([Type of School:] = N'Farm' OR [Type of School:] = N'Public' OR [Type of School:] = N'Hospital' OR [Type of School:] = N'Independent')) ORDER BY T2.DC, SchoolName " & vbCrLf
         Return Strings
     End Function
     Public Function vw_LatestImportAllYears_NotFS(ByVal vw As Boolean) As String
@@ -215,7 +214,7 @@ Module modSQL
                        & "FROM dbo.AbsenteeStatistics AS ASt INNER JOIN " & vbCrLf _
                        & "vw_LatestImportAllYears_NoDetail AS vwLIAY ON ASt.EmisCode = vwLIAY.EmisCode AND ASt.ImportYear = vwLIAY.ImportYear AND " & vbCrLf _
                        & "ASt.ImportMonth = vwLIAY.ImportMonth " & vbCrLf _
-                       & "WHERE     (YEAR(ASt.WeekId) = @iYear) AND (vwLIAY.Computer like @EMIS) " & vbCrLf _
+                       & "WHERE     (YEAR(ASt.WeekId) = @iYear) AND (vwLIAY.EmisCode like @EMIS) " & vbCrLf _
                        & "GROUP BY vwLIAY.EmisCode, vwLIAY.ImportMonth, vwLIAY.ImportYear" & vbCrLf _
                          & "END"
     End Function

@@ -1,13 +1,14 @@
 ''' <summary>M1 Transfer Data and M5 Create Procedures, on warehouses the program makes (Add Tables: Dynamic, Create Procedures).</summary>
 Public Class ImportTests
     Friend Const Emis As String = "500123456", Done As String = "Database Transfer: Transfer is done"
+    Friend Const Attendance As String = "CREATE TABLE AbsenteeStatistics (Id INTEGER, WeekId DATETIME, Grade TEXT(5), Class TEXT(5), Gender TEXT(1), TotalAbsent INTEGER, " &
+        "TotalAttended INTEGER, PossAttended INTEGER, Days INTEGER, AveAttended DOUBLE, Enrolment INTEGER, Datayear TEXT(4));"
 
     ''' <summary>A school database with the General_Info columns the views and the upload read.</summary>
     Friend Shared Function MakeSchool(name As String, Optional extra As String = "") As String
         Dim cols = "District,District5,Address3,TelCode1,Telephone1,FaxCode,Fax,ExamCentreNumber,EMail,EmailAlt".Split(","c).Select(Function(c) "ALTER TABLE General_Info ADD " & c & " TEXT(50);")
         Return School.Make(Path.Combine(School.TempDir(name), "school.mdb"), Emis, "Green Valley Primary", String.Concat(cols) &
-            "ALTER TABLE General_Info ADD TSSchoolStatus SMALLINT;ALTER TABLE General_Info ADD SpecialReport BIT;CREATE TABLE AbsenteeStatistics (Id INTEGER, WeekId DATETIME, Grade TEXT(5), " &
-            "Class TEXT(5), Gender TEXT(1), TotalAbsent INTEGER, TotalAttended INTEGER, PossAttended INTEGER, Days INTEGER, AveAttended DOUBLE, Enrolment INTEGER, Datayear TEXT(4));" & extra)
+            "ALTER TABLE General_Info ADD TSSchoolStatus SMALLINT;ALTER TABLE General_Info ADD SpecialReport BIT;" & Attendance & extra)
     End Function
 
     ''' <summary>Runs a click on the main window with the file dialog's FileName set.</summary>
@@ -146,11 +147,13 @@ Public Class ImportTests
         Assert.Equal({"vw_LatestImportAllYears", "vw_LatestImportAllYears_NoDetail", "vwLIA_NotLatestImportAll", "vwLIA_TablesColumns"}, names("views"))
         Dim created = CDate(Db.Scalar(wh, "SELECT create_date FROM sys.views WHERE name = 'vwLIA_TablesColumns'"))
         Threading.Thread.Sleep(20)
-        ' FS: each existing object asks first (Yes only for vwLIA_TablesColumns); No keeps the Other province's vw_LatestImportAllYears.
-        Procedures(True, DialogResult.No, DialogResult.No, DialogResult.Yes, DialogResult.No, DialogResult.No)
-        Assert.Equal({"spLIA_TableNames", "spLIA_TableColumns", "vwLIA_TablesColumns", "vwLIA_NotLatestImportAll", "vw_LatestImportAllYears"}.Select(Function(n) "Drop it: " & n & " already exists, recreate it?"), UI.Messages.Take(5))
-        ' sp_LatestAttendanceCount reads a Computer column that vw_LatestImportAllYears_NoDetail lacks: SQL Server refuses it (207).
-        Assert.Subset(names("procedures").ToHashSet, {"sp_LatestAttendance", "sp_LatestMarkCount", "spLIA_TableColumns", "spLIA_TableNames"}.ToHashSet)
+        ' FS: each existing object asks first (Yes for vwLIA_TablesColumns and both latest-import views).
+        Procedures(True, DialogResult.No, DialogResult.No, DialogResult.Yes, DialogResult.No, DialogResult.Yes, DialogResult.Yes)
+        Assert.Equal({"spLIA_TableNames", "spLIA_TableColumns", "vwLIA_TablesColumns", "vwLIA_NotLatestImportAll", "vw_LatestImportAllYears", "vw_LatestImportAllYears_NoDetail"}.
+                     Select(Function(n) "Drop it: " & n & " already exists, recreate it?").Append("Done: Completed"), UI.Messages)
+        Assert.Equal({"sp_LatestAttendance", "sp_LatestAttendanceCount", "sp_LatestMarkCount", "spLIA_TableColumns", "spLIA_TableNames"}, names("procedures"))
+        Assert.Equal({"vw_LatestImportAllYears", "vw_LatestImportAllYears_NoDetail", "vwLIA_NotLatestImportAll", "vwLIA_TablesColumns"}, names("views"))
+        Assert.Equal(0, Db.Scalar(wh, "SELECT COUNT(SubDC) FROM vw_LatestImportAllYears")) ' the Free State view, on the province's school list
         Assert.True(CDate(Db.Scalar(wh, "SELECT create_date FROM sys.views WHERE name = 'vwLIA_TablesColumns'")) > created)
         ' A Free State import marks the school special: status 7.
         Transfer(s, 3, 2025)

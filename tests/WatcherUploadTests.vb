@@ -7,7 +7,7 @@ Public Class WatcherUploadTests
     Implements IDisposable
     ' Upload period: last month, never December (December needs the promotions table).
     Shared ReadOnly Mon As Date = Now.AddMonths(If(Now.AddMonths(-1).Month = 12, -2, -1))
-    Const Cols = "District,Address3,TelCode1,Telephone1,FaxCode,Fax,ExamCentreNumber,EMail,EmailAlt,TSSchoolStatus" ' what the views read
+    Const Cols = "District,District5,Address3,TelCode1,Telephone1,FaxCode,Fax,ExamCentreNumber,EMail,EmailAlt,TSSchoolStatus" ' what the views read
     Const FS = "dbserver1.example", Running = "Watcher Cancelled: Replication is currently running, please try again later."
     Shared ReadOnly Bad As New String("x"c, 60) ' too long for Learner_Info.Surname: the upload fails
     Shared Function F() As CaltaTra.fMain
@@ -19,7 +19,7 @@ Public Class WatcherUploadTests
 
     Shared Sub Mdb(dir As String, emis As String, Optional surname As String = "Mokoena")
         School.Make(Path.Combine(dir, emis & ".mdb"), emis, "School " & emis, String.Concat(Cols.Split(","c).Select(Function(c) "ALTER TABLE General_Info ADD " & c & If(c.StartsWith("TS"), " INTEGER;", " TEXT(50);"))) &
-            "UPDATE General_Info SET District = 'DC19';UPDATE Learner_Info SET Surname = '" & surname & "';")
+            "UPDATE General_Info SET District = 'DC19';UPDATE Learner_Info SET Surname = '" & surname & "';" & ImportTests.Attendance & "CREATE TABLE ReportMarks (Datayear TEXT(4));")
     End Sub
 
     Shared Function Folder(name As String) As String ' its path holds the month and year
@@ -40,8 +40,8 @@ Public Class WatcherUploadTests
             Dim m = F()
             m.OpenFile1.FileName = Path.Combine(src, "400000000.mdb")
             UI.Click(m.btnAddTableDynamic)
-            m.rbOther.Checked = True
-            For Each b In {m.cbSP_TNames, m.cbSP_TColumns, m.cbVW_TsColumns, m.cbVW_NotLatest, m.cbVW_LatestAll} : b.Checked = True : Next
+            If server = FS Then m.rbFS.Checked = True Else m.rbOther.Checked = True
+            For Each b In {m.cbSP_TNames, m.cbSP_TColumns, m.cbVW_TsColumns, m.cbVW_NotLatest, m.cbVW_LatestAll, m.cbSP_LatestMarkC, m.cbSP_LatestAtt, m.cbSP_LatestAttC} : b.Checked = True : Next
             UI.Click(m.btnProc)
             If archive Then UI.Click(m.btnArchive)
         End Sub, DialogResult.OK, DialogResult.No)
@@ -177,9 +177,12 @@ Public Class WatcherUploadTests
         End Sub)
         Mdb(dir, good) : Mdb(dir, fail, Bad)
         Start(dir, 3, False, False, False, False, fs:=True)
+        Dim loaded = UI.Messages.ToList
         Queue(2)
         UI.Run(Sub() Tick("Upload"))
         WaitFor(Function() C("lvUploaded").Items.Count = 2, 60)
+        UI.Run(Sub() Tick("Upload")) ' idle: a failed load of the Free State procedures is retried, and shown, on every tick
+        Assert.Equal({"Please Note: No " & Mon.Year & " Latest Attendance Count found"}, loaded.Concat(UI.Messages).Select(Function(m) m.Split(ControlChars.Cr)(0)))
         Dim mails = IO.File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.run/mail.log")).Split({"MESSAGE FOLLOWS"}, StringSplitOptions.None)
         Dim failed = mails.Single(Function(m) m.Contains("Subject: UPLOAD FAILED (" & fail & ")")) ' the path names the district
         Assert.Matches("To: .*thabo@dc19.example", failed)
