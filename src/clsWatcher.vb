@@ -165,33 +165,33 @@ Public Class clsWatcher
     End Function
     Private Function RemRet(ByVal dbPath As String) As Boolean
         Dim oldb As New System.Data.OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dbPath & ";Jet OLEDB:Database Password=" & dbPass & ";")
-        Dim oCmd As New Data.OleDb.OleDbCommand("SELECT ID, Address1, Address2, Address3 FROM Learner_Info  WHERE (((InStr([Address1],Chr(13)))=True)) OR (((InStr([Address2],Chr(13)))=True)) OR (((InStr([Address3],Chr(13)))=True)) OR (((InStr([Address1],Chr(10)))=True)) OR (((InStr([Address2],Chr(10)))=True)) OR (((InStr([Address3],Chr(10)))=True));", oldb)
+        Dim oCmd As New Data.OleDb.OleDbCommand("SELECT ID, Address1, Address2, Address3 FROM Learner_Info  WHERE (((InStr([Address1],Chr(13)))>0)) OR (((InStr([Address2],Chr(13)))>0)) OR (((InStr([Address3],Chr(13)))>0)) OR (((InStr([Address1],Chr(10)))>0)) OR (((InStr([Address2],Chr(10)))>0)) OR (((InStr([Address3],Chr(10)))>0));", oldb)
         Dim oDa As New System.Data.OleDb.OleDbDataAdapter(oCmd)
         Try
             If oldb.State <> ConnectionState.Open Then oldb.Open()
             Dim dt As New DataSet
             oDa.Fill(dt, "L")
-            oCmd.CommandText = "SELECT ParentID, StreetAddress1, StreetAddress2, StreetAddress3, PostalAddress1, PostalAddress2,PostalAddress3 FROM Parent_Info WHERE (((InStr([StreetAddress1],Chr(13)))=True)) OR (((InStr([StreetAddress2],Chr(13)))=True)) OR (((InStr([StreetAddress3],Chr(13)))=True)) OR (((InStr([StreetAddress1],Chr(10)))=True) OR ((InStr([PostalAddress1],Chr(10)))=True)) OR (((InStr([StreetAddress2],Chr(10)))=True) OR ((InStr([PostalAddress2],Chr(10)))=True)) OR (((InStr([StreetAddress3],Chr(10)))=True) OR ((InStr([PostalAddress3],Chr(10)))=True)) OR (((InStr([PostalAddress1],Chr(13)))=True)) OR (((InStr([PostalAddress2],Chr(13)))=True)) OR (((InStr([PostalAddress3],Chr(13)))=True));"
+            oCmd.CommandText = "SELECT ParentID, StreetAddress1, StreetAddress2, StreetAddress3, PostalAddress1, PostalAddress2,PostalAddress3 FROM Parent_Info WHERE (((InStr([StreetAddress1],Chr(13)))>0)) OR (((InStr([StreetAddress2],Chr(13)))>0)) OR (((InStr([StreetAddress3],Chr(13)))>0)) OR (((InStr([StreetAddress1],Chr(10)))>0) OR ((InStr([PostalAddress1],Chr(10)))>0)) OR (((InStr([StreetAddress2],Chr(10)))>0) OR ((InStr([PostalAddress2],Chr(10)))>0)) OR (((InStr([StreetAddress3],Chr(10)))>0) OR ((InStr([PostalAddress3],Chr(10)))>0)) OR (((InStr([PostalAddress1],Chr(13)))>0)) OR (((InStr([PostalAddress2],Chr(13)))>0)) OR (((InStr([PostalAddress3],Chr(13)))>0));"
             oDa.Fill(dt, "P")
             For Each r As DataRow In dt.Tables("L").Rows
                 oCmd.CommandText = "UPDATE Learner_Info SET Address1 = ?, Address2 = ?, Address3 = ? WHERE ID = ?"
                 oCmd.Parameters.Clear()
                 ' Only CR LF pairs are removed. A lone CR or LF stays in the address.
-                oCmd.Parameters.AddWithValue("@Address1", r("Address1").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@Address2", r("Address2").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@Address3", r("Address3").ToString.Replace(Environment.NewLine, ""))
+                oCmd.Parameters.AddWithValue("@Address1", r("Address1").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@Address2", r("Address2").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@Address3", r("Address3").ToString.Replace(vbCrLf, ""))
                 oCmd.Parameters.AddWithValue("@ID", r("ID"))
                 oCmd.ExecuteNonQuery()
             Next
             For Each r As DataRow In dt.Tables("P").Rows
                 oCmd.CommandText = "UPDATE Parent_Info SET StreetAddress1 = ?, StreetAddress2 = ?, StreetAddress3 = ?, PostalAddress1 = ?, PostalAddress2 = ?, PostalAddress3 = ? WHERE ParentID = ?"
                 oCmd.Parameters.Clear()
-                oCmd.Parameters.AddWithValue("@StreetAddress1", r("StreetAddress1").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@StreetAddress2", r("StreetAddress2").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@StreetAddress3", r("StreetAddress3").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@PostalAddress1", r("PostalAddress1").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@PostalAddress2", r("PostalAddress2").ToString.Replace(Environment.NewLine, ""))
-                oCmd.Parameters.AddWithValue("@PostalAddress3", r("PostalAddress3").ToString.Replace(Environment.NewLine, ""))
+                oCmd.Parameters.AddWithValue("@StreetAddress1", r("StreetAddress1").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@StreetAddress2", r("StreetAddress2").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@StreetAddress3", r("StreetAddress3").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@PostalAddress1", r("PostalAddress1").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@PostalAddress2", r("PostalAddress2").ToString.Replace(vbCrLf, ""))
+                oCmd.Parameters.AddWithValue("@PostalAddress3", r("PostalAddress3").ToString.Replace(vbCrLf, ""))
                 oCmd.Parameters.AddWithValue("@ParentID", r("ParentID"))
                 oCmd.ExecuteNonQuery()
             Next

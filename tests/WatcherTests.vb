@@ -152,7 +152,8 @@ Public Class WatcherTests
         Db.Exec("data", "INSERT INTO [96Address] (Computer, [School_Name:], EMail, DataYear) VALUES (@p0, 'Green/Valley Primary', 'gv@schools.example', @p1)", emis, Now.Year)
         Dim dir = School.TempDir("recomp/" & Period & "/in")
         Mdb(dir, "sub 1.mdb", emis, "INSERT INTO General_Info VALUES ('x', 'y', '2026-01-01 00:00:00');" &
-            "CREATE TABLE Parent_Info (ParentID INTEGER, StreetAddress1 TEXT, StreetAddress2 TEXT, StreetAddress3 TEXT, PostalAddress1 TEXT, PostalAddress2 TEXT, PostalAddress3 TEXT);")
+            "CREATE TABLE Parent_Info (ParentID INTEGER, StreetAddress1 TEXT, StreetAddress2 TEXT, StreetAddress3 TEXT, PostalAddress1 TEXT, PostalAddress2 TEXT, PostalAddress3 TEXT);" &
+            "UPDATE Learner_Info SET Address1 = 'Plot 5' || char(13, 10) || 'Farm', Address3 = 'Town' || char(13, 10);INSERT INTO Parent_Info VALUES (1, 'St' || char(13, 10) || 'Two', '', '', '', 'PO' || char(13, 10) || 'Box', '');")
         SignInFS(True, True, True)
         Dim final = "GREENVALLEY PRIMARY " & emis & ".mdb"
         Watch(dir, Function() Items("lvDest").Contains(final))
@@ -161,6 +162,9 @@ Public Class WatcherTests
         Using c As New SqliteConnection("Data Source=" & Path.Combine(dir, final)), cmd As New SqliteCommand("SELECT EmisCode FROM General_Info", c)
             Dim t As New DataTable : c.Open() : t.Load(cmd.ExecuteReader())
             Assert.Equal({emis}, t.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+            cmd.CommandText = "SELECT Address1, Address3, StreetAddress1, PostalAddress2 FROM Learner_Info, Parent_Info" ' Fix took the CR LF out
+            t = New DataTable : t.Load(cmd.ExecuteReader())
+            Assert.Equal({"Plot 5Farm", "Town", "StTwo", "POBox"}, t.Rows(0).ItemArray)
         End Using
         Dim log = File.ReadAllText(Path.Combine(dir, "Log.txt"))
         Assert.Contains("    -  sub 1.mdb (", log)
