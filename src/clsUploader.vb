@@ -1148,9 +1148,9 @@ Public Class clsUploader
         Catch ex As Exception
             bCommit = False
             Dim exc As String
-            ' The message is matched on the exact SQL Server text; any other wording is reported
-            ' raw.
-            If ex.Message = "Invalid column name 'SpecialReport'." Then
+            ' The message is matched on the SQL Server text it starts with; any other wording is
+            ' reported raw.
+            If ex.Message.StartsWith("Invalid column name 'SpecialReport'.") Then
                 exc = "There is no SpecialReport field in the Gen_info table. Please create it first." & vbCrLf & "This school was imported as a normal school. Please update it manually "
             Else
                 exc = ex.Message
@@ -1324,11 +1324,11 @@ quitIt:
             End Try
             ' These three errors skip the table without touching bCommit: a missing warehouse
             ' table, an unreadable Access table, or bad FROM syntax.
-            If ex.Message = "Invalid object name '" & table_name & "'." Then
+            If ex.Message.StartsWith("Invalid object name '" & table_name & "'.") Then
                 Exit Sub
-            ElseIf ex.Message = "Record(s) cannot be read; no read permission on '" & table_name & "'." Then
+            ElseIf ex.Message.StartsWith("Record(s) cannot be read; no read permission on '" & table_name & "'.") Then
                 Exit Sub
-            ElseIf ex.Message = "Syntax error in FROM clause." Then
+            ElseIf ex.Message.StartsWith("Syntax error in FROM clause.") Then
                 Exit Sub
             End If
             bCommit = False
@@ -1516,11 +1516,11 @@ quitIt:
             End Try
             ' The same three errors as in SelectTable skip the table quietly and leave bCommit as
             ' it is.
-            If ex.Message = "Invalid object name '" & table_name & "'." Then
+            If ex.Message.StartsWith("Invalid object name '" & table_name & "'.") Then
                 Exit Sub
-            ElseIf ex.Message = "Record(s) cannot be read; no read permission on '" & table_name & "'." Then
+            ElseIf ex.Message.StartsWith("Record(s) cannot be read; no read permission on '" & table_name & "'.") Then
                 Exit Sub
-            ElseIf ex.Message = "Syntax error in FROM clause." Then
+            ElseIf ex.Message.StartsWith("Syntax error in FROM clause.") Then
                 Exit Sub
             End If
             bCommit = False

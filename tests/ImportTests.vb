@@ -126,6 +126,14 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub ATableTheWarehouseLacksIsSkipped()
+        Dim wh = Warehouse(MakeSchool("imp6"))
+        Transfer(MakeSchool("imp7", "CREATE TABLE [Paste Errors] (x INTEGER);INSERT INTO [Paste Errors] VALUES (1);"), 3, 2025)
+        Assert.Equal(Done, UI.Messages.Last)
+        AssertCounts(wh, 3, 1)
+    End Sub
+
+    <Fact>
     Public Sub AFutureMonthIsImportedOnlyWhenConfirmed()
         Dim s = MakeSchool("imp3")
         Dim wh = Warehouse(s)
