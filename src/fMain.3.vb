@@ -105,6 +105,7 @@ Partial Public Class fMain
                 dgReport.Refresh()
                 ' This removes rows only. The columns stay, and Fill adds the new rows to the same
                 ' table.
+                dgReport.DataSource = Nothing
                 ds.Tables("SchoolInfo")?.Clear()
                 Dim SQlCmd As New SqlClient.SqlCommand
                 SQlCmd.CommandText = "SELECT EmisCode,SchoolName,ImportDate FROM General_Info where ImportYear=@ImportYear" & " AND ImportMonth=@ImportMonth"
@@ -152,10 +153,11 @@ Partial Public Class fMain
                 connTo.Close()
                 connTo.ConnectionString = ConnToString
                 dgReport.Refresh()
+                dgReport.DataSource = Nothing
                 ds.Tables("SchoolInfo")?.Clear()
                 Dim SqlCmd As New SqlClient.SqlCommand
                 SqlCmd.CommandText = "SELECT General_Info.EmisCode,General_Info.SchoolName,count(Learner_Info.LearnerId)as Number_of_Learners" & _
-                " FROM Learner_Info, General_Info where General_Info.EmisCode=Learner_Info.Emiscode AND Learner_Info.Status='C' AND Learner_Info.ImportYear=@ImportYear AND Learner_Info.ImportMonth=@ImportMonth" & _
+                " FROM Learner_Info, General_Info where General_Info.EmisCode=Learner_Info.Emiscode AND Learner_Info.ImportMonth=General_Info.ImportMonth AND Learner_Info.ImportYear=General_Info.ImportYear AND Learner_Info.Status='C' AND Learner_Info.ImportYear=@ImportYear AND Learner_Info.ImportMonth=@ImportMonth" & _
                 " Group by General_Info.EmisCode,General_Info.SchoolName"
                 SqlCmd.Parameters.AddWithValue("@ImportYear", Tyear & "")
                 SqlCmd.Parameters.AddWithValue("@ImportMonth", Tmonth & "")

@@ -100,7 +100,7 @@ Public Class SetupTests
         Dim wh = Db.NewWarehouse("M2W")
         Db.Exec(wh, "CREATE TABLE General_Info (EmisCode varchar(9), SchoolName nvarchar(100), District nvarchar(50), ImportDate smalldatetime, ImportYear nvarchar(4), ImportMonth int)" &
                 " CREATE TABLE Learner_Info (EmisCode varchar(9), LearnerId int, Status nvarchar(1), ImportYear nvarchar(4), ImportMonth int)")
-        Db.Exec(wh, "INSERT INTO General_Info VALUES ('100', 'Beta High', 'East', '2025-03-04', '2025', 3), ('200', 'Alpha Primary', 'West', '2025-03-05', '2025', 3), ('300', 'Gamma', 'West', '2025-02-05', '2025', 2)" &
+        Db.Exec(wh, "INSERT INTO General_Info VALUES ('100', 'Beta High', 'East', '2025-03-04', '2025', 3), ('100', 'Beta High', 'East', '2025-02-04', '2025', 2), ('200', 'Alpha Primary', 'West', '2025-03-05', '2025', 3), ('300', 'Gamma', 'West', '2025-02-05', '2025', 2)" &
                 " INSERT INTO Learner_Info VALUES ('100', 1, 'C', '2025', 3), ('100', 2, 'C', '2025', 3), ('100', 3, 'L', '2025', 3), ('100', 6, 'C', '2025', 2), ('200', 4, 'C', '2025', 3), ('300', 5, 'C', '2025', 2)")
         Dim mdb = School.Make(Path.Combine(School.TempDir("m2"), "school.mdb"), "500100300", "Other School")
         Db.SignIn(wh)
@@ -110,16 +110,16 @@ Public Class SetupTests
                    CaltaTra.modLURITS.ds.Tables.Clear() ' as a new start of the program finds it
                    ' The period the last Transfer Data or watcher Start chose.
                    CaltaTra.modLURITS.YearSelector("2025") : CaltaTra.modLURITS.MonthSelector("March")
-                   Dim grid = Function() CType(f.dgReport.DataSource, DataTable).Rows.Cast(Of DataRow)
+                   Dim grid = Function() f.dgReport.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells) ' the rows the grid shows
                    For Each learners In {learnersFirst, Not learnersFirst}
                        If learners Then
                            f.NumberOfToolStripMenuItem.PerformClick()
                            Assert.Equal("Number of Current Learners per school", f.lblR.Text)
-                           Assert.Equal({"100:2", "200:1"}, grid().Select(Function(r) r("EmisCode") & ":" & r("Number_of_Learners")).OrderBy(Function(x) x))
+                           Assert.Equal({"100:2", "200:1"}, grid().Select(Function(r) r("EmisCode").Value & ":" & r("Number_of_Learners").Value).OrderBy(Function(x) x))
                        Else
                            f.SchoolsImportedThisMonthToolStripMenuItem.PerformClick()
                            Assert.Equal("List of Schools imported for this month", f.lblR.Text)
-                           Assert.Equal({"100 Beta High", "200 Alpha Primary"}, grid().Select(Function(r) r("EmisCode") & " " & r("SchoolName")).OrderBy(Function(x) x))
+                           Assert.Equal({"100 Beta High", "200 Alpha Primary"}, grid().Select(Function(r) r("EmisCode").Value & " " & r("SchoolName").Value).OrderBy(Function(x) x))
                        End If
                        Assert.True(f.btnExport.Enabled AndAlso f.dgReport.Enabled)
                    Next
