@@ -41,6 +41,7 @@ Partial Public Class fMain
             MessageBox.Show(c.msgA, "Archive All Failure", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
         End If
         LockStuffArchiving(True)
+        KillUpload()
     End Sub
     Public Delegate Sub ArchAllStatus(ByVal sTXT As String, ByVal vpBar As String, ByVal vTbl As String)
     Public Delegate Sub DelMoveDList(ByVal justBack As Boolean, ByVal Archiving As Boolean, ByVal NoProb As Boolean, ByVal iName As String)

@@ -52,9 +52,14 @@ Public Class ArchiveTests
         Assert.Equal("Archive All Complete: Archive Complete - The archiving is done!" & vbCrLf, UI.Messages.Single)
         AssertMonths(wh, arch, "3", "2")
         Assert.Equal("2,3", String.Join(",", Col(wh, "SELECT ImportMonth FROM Databases_Imported ORDER BY 1")))
-        ' Deleting without archiving warns first; No leaves archiving on.
-        Db.SignIn(wh, arch)
+        ' The window is unlocked again: the user goes on to the Import Database tab and imports.
+        Assert.True(UI.Ask(Function()
+                               Dim t = MainTests.Main().TabControl1, other = If(t.SelectedIndex = 0, 1, 0)
+                               t.SelectedIndex = other
+                               Return t.SelectedIndex = other AndAlso MainTests.Main().ddbMonth.Enabled
+                           End Function))
         ImportTests.Transfer(s, 1, 2025, DialogResult.Yes)
+        ' Deleting without archiving warns first; No leaves archiving on.
         UI.Run(Sub() MainTests.Main().cbArchDelData.Checked = True, DialogResult.No)
         Assert.Equal("WARNING: This will delete the old data in your Warehouse without Archiving!" & vbNewLine & vbNewLine & "Are your sure you want to disable Archiving?", UI.Messages.Single)
         Assert.False(UI.Ask(Function() MainTests.Main().cbArchDelData.Checked))
