@@ -54,9 +54,9 @@ Public Class ArchiveTests
         Assert.Equal("2,3", String.Join(",", Col(wh, "SELECT ImportMonth FROM Databases_Imported ORDER BY 1")))
         ' The window is unlocked again: the user goes on to the Import Database tab and imports.
         Assert.True(UI.Ask(Function()
-                               Dim t = MainTests.Main().TabControl1, other = If(t.SelectedIndex = 0, 1, 0)
+                               Dim m = MainTests.Main(), t = m.TabControl1, other = If(t.SelectedIndex = 0, 1, 0)
                                t.SelectedIndex = other
-                               Return t.SelectedIndex = other AndAlso MainTests.Main().ddbMonth.Enabled
+                               Return t.SelectedIndex = other AndAlso m.ddbMonth.Enabled
                            End Function))
         ImportTests.Transfer(s, 1, 2025, DialogResult.Yes)
         ' Deleting without archiving warns first; No leaves archiving on.

@@ -35,17 +35,12 @@ Public Class WatcherUploadTests
         End Sub)
         Db.SignIn(wh, If(archive, Db.NewDatabase("Wa"), Nothing), server:=server)
         Mdb(src, "400000000")
-        UI.OnDialog = AddressOf UI.CancelFileDialogs
-        UI.Run(Sub()
-            Dim m = F()
-            m.OpenFile1.FileName = Path.Combine(src, "400000000.mdb")
-            UI.Click(m.btnAddTableDynamic)
-            If server = FS Then m.rbFS.Checked = True Else m.rbOther.Checked = True
-            For Each b In {m.cbSP_TNames, m.cbSP_TColumns, m.cbVW_TsColumns, m.cbVW_NotLatest, m.cbVW_LatestAll, m.cbSP_LatestMarkC, m.cbSP_LatestAtt, m.cbSP_LatestAttC} : b.Checked = True : Next
-            UI.Click(m.btnProc)
-            If archive Then UI.Click(m.btnArchive)
-        End Sub, DialogResult.OK, DialogResult.No)
-        Assert.True(3 = UI.Messages.Count, String.Join(" | ", UI.Messages))
+        ImportTests.AddTables(Path.Combine(src, "400000000.mdb"), DialogResult.OK, DialogResult.No)
+        Dim msgs = UI.Messages.ToList
+        ImportTests.Procedures(server = FS)
+        msgs.AddRange(UI.Messages)
+        If archive Then UI.Run(Sub() UI.Click(F().btnArchive)) : msgs.AddRange(UI.Messages)
+        Assert.True(3 = msgs.Count, String.Join(" | ", msgs))
         Return wh
     End Function
 
