@@ -98,8 +98,9 @@ Public Class clsArchiveUpdater
                         If wField.Item("TypeName") = aField.Item("TypeName") Then
                             ' Widen when the warehouse length is larger. A MAX column reports -1,
                             ' which is never larger, so the next branch handles it. For example,
-                            ' warehouse -1 against archive 50 becomes MAX.
-                            If CInt(wField.Item("Lenght")) > CInt(aField.Item("Lenght")) Then
+                            ' warehouse -1 against archive 50 becomes MAX. An archive MAX column
+                            ' is left as it is.
+                            If CInt(wField.Item("Lenght")) > CInt(aField.Item("Lenght")) And CInt(aField.Item("Lenght")) <> -1 Then
                                 Altqueries += build(True, t, (aField.Item("ColumnName")), wField.Item("TypeName").ToString.ToLower, wField.Item("Lenght"), "ALTER COLUMN")
                                 cAltered += 1
                             ElseIf CInt(wField.Item("Lenght")) = -1 And (wField.Item("TypeName").ToString.ToLower = "nvarchar" Or wField.Item("TypeName").ToString.ToLower = "varchar") _
@@ -161,15 +162,16 @@ Public Class clsArchiveUpdater
     End Sub
 
     ''' <summary>
-    ''' Only lowercase varchar and nvarchar get a length; other types are written bare. -1 becomes
-    ''' MAX. nvarchar lengths are halved, so 100 gives nvarchar(50).
+    ''' Only lowercase varchar, nvarchar, char, nchar, varbinary and binary get a length; other
+    ''' types are written bare. -1 becomes MAX. nvarchar and nchar lengths are halved, so 100
+    ''' gives nvarchar(50).
     ''' </summary>
     Public Function build(ByVal Alter As Boolean, ByVal tbl As String, ByVal col As String, ByVal type As String, ByVal length As String, Optional ByVal what As String = Nothing) As String
 
-        If type = "varchar" Or type = "nvarchar" Then
+        If type = "varchar" Or type = "nvarchar" Or type = "char" Or type = "nchar" Or type = "varbinary" Or type = "binary" Then
             If length = "-1" Then
                 length = "MAX"
-            ElseIf type = "nvarchar" Then
+            ElseIf type = "nvarchar" Or type = "nchar" Then
                 
                 length = CInt(length) / 2
             End If
@@ -185,8 +187,7 @@ Public Class clsArchiveUpdater
     End Function
 
     ''' <summary>
-    ''' Errors are swallowed, so a False result carries no message. connToArchived must already be
-    ''' open.
+    ''' An error is shown and gives False. connToArchived must already be open.
     ''' </summary>
     Public Function executeA(ByVal comm As String) As Boolean
         Try
@@ -199,6 +200,7 @@ Public Class clsArchiveUpdater
             Return True
 
         Catch ex As Exception
+            Trap(ex.Message, "executeA()")
             Return False
         End Try
 

@@ -56,7 +56,7 @@ Public Class clsArchiver
                     Dim wFields As String = ""
                     Dim aFields As String = ""
                     Dim wRFields() As DataRow = dsWTF.Tables("Fields").Select("TableName = '" & wTable & "'")
-                    Dim aRFields() As DataRow = dsWTF.Tables("Fields").Select("TableName = '" & eTable & "'")
+                    Dim aRFields() As DataRow = dsATF.Tables("Fields").Select("TableName = '" & eTable & "'")
                     For Each wRField As DataRow In wRFields
                         ' rowguid columns are left out of both lists, so they are neither compared
                         ' nor copied.
@@ -229,9 +229,9 @@ Public Class clsArchiver
                     cmd.Transaction = sqlAMaintrans
                 End If
             End If
-            Dim rowsAffected As Integer = cmd.ExecuteNonQuery
-            ' ExecuteNonQuery returns -1 when no row count is reported. Here both -1 and 0 count
-            ' as failure.
+            ' A select counts the rows it returns, up to one. ExecuteNonQuery returns -1 when no
+            ' row count is reported. Here both -1 and 0 count as failure.
+            Dim rowsAffected As Integer = If(isDelete, cmd.ExecuteNonQuery, If(cmd.ExecuteScalar Is Nothing, 0, 1))
             If rowsAffected = 0 Or rowsAffected = -1 Then
                 Return False
             Else
@@ -249,6 +249,7 @@ Public Class clsArchiver
                 Catch
                 End Try
             End If
+            deleteUC.Dispose()
         End Try
     End Function
 
@@ -286,7 +287,9 @@ Public Class clsArchiver
 
     Private Function GenInfo(ByVal qFields As String) As Boolean
         _DelStatus.Invoke(tVarA, "Exporting General_Info")
-        ' Same order as other tables: copy first, delete only after the copy succeeds.
+        ' Same order as other tables: rows archived before for the same period are replaced,
+        ' then the copy goes in, and the warehouse rows are deleted only after it succeeds.
+        executeA(DeleteQ("General_Info"), True)
         If executeW(InsertQ("General_Info", qFields, "General_Info", qFields), True) Then
             _DelStatus.Invoke(tVarA, "Archiving General_Info")
             If executeW(DeleteQ("General_Info"), True) Then

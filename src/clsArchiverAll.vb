@@ -56,7 +56,7 @@ Public Class clsArchiverAll
                     Dim synA As String = ""
                     Dim selW As String = ""
                     Dim wFields() As DataRow = dsWTF.Tables("Fields").Select("TableName = '" & wTableName & "'")
-                    Dim aFields() As DataRow = dsWTF.Tables("Fields").Select("TableName = '" & aTableName & "'")
+                    Dim aFields() As DataRow = dsATF.Tables("Fields").Select("TableName = '" & aTableName & "'")
 
                     For Each wField As DataRow In wFields
                         ' rowguid is left out of both lists, case-insensitively, so it is neither
@@ -72,7 +72,7 @@ Public Class clsArchiverAll
                     Next
 
                     ' Both lists carry the same table name, so they are equal only when the
-                    ' columns have the same names in the same order. At least one column is
+                    ' warehouse and archive columns have the same names in the same order. At least one column is
                     ' required. The four named tables go to the branches below instead.
                     If synA = selW And (synA + selW).Length <> 0 And wTableName <> "General_Info" And wTableName <> "Databases_Imported" And _
                     wTableName <> "TransactionFiles" And wTableName <> "CurrentExtractionPeriod" Then
@@ -222,7 +222,7 @@ Public Class clsArchiverAll
     End Sub
 
     ''' <summary>
-    ''' Returns True only when the command reports rows affected; 0 and -1 give False. Under
+    ''' A delete returns True only when it reports rows affected; a select, when it returns a row. Under
     ''' locking, deletes join the archive transaction. Other commands run on their own connection in
     ''' a read-uncommitted transaction, which is committed in Finally.
     ''' </summary>
@@ -246,7 +246,7 @@ Public Class clsArchiverAll
                 End If
             End If
 
-            Dim ra As Integer = commande.ExecuteNonQuery()
+            Dim ra As Integer = If(isDelete, commande.ExecuteNonQuery(), If(commande.ExecuteScalar() Is Nothing, 0, 1))
 
             If ra = 0 Or ra = -1 Then
                 Return False
@@ -266,6 +266,7 @@ Public Class clsArchiverAll
                 Catch
                 End Try
             End If
+            connAAU.Dispose()
         End Try
     End Function
     ''' <summary>
@@ -336,6 +337,8 @@ Public Class clsArchiverAll
 
         If Not uDelD Then
             _aaStatus("General_Info - EXPORTING", CDbl(tCount) - 0.5, tCount)
+            ' Rows archived before for the same period are replaced, as for the other tables.
+            executeA(DeleteQ("General_Info"), True)
             ex = executeW(InsertQ("General_Info", qFields, "General_Info", qFields), True)
         Else
             ex = True

@@ -19,6 +19,7 @@ Public Class clsExtractor
         ' no separator; with no backslash the folder is empty and IsInsideFolder resolves against
         ' the current directory.
         Dim folder As String = fullZip.Substring(0, fullZip.LastIndexOf("\") + 1)
+        Dim zip As ZipFile = Nothing
         Try
             Dim cnt As Int16 = 0
 
@@ -65,7 +66,7 @@ Public Class clsExtractor
             End Try
 
             If cnt = 0 Then
-                Dim zip As ZipFile = ZipFile.Read(fullZip)
+                zip = ZipFile.Read(fullZip)
 
                 ' Every entry is checked before anything is extracted, so one outside entry aborts
                 ' the whole archive and reaches the outer handler.
@@ -103,6 +104,8 @@ Public Class clsExtractor
 
             _DelMoveList(False, True, nameZip, "zip")
         Catch ex As Exception
+            ' A ZipFile left open by a failed check or extraction is released before the move.
+            If zip IsNot Nothing Then zip.Dispose()
             If ex.Message.ToLower.Contains("root element is missing") Then
                 sendMail("Zip Extraction Error - Package not created by Grabber", ex.Message.ToString & vbCrLf & vbCrLf & "PLEASE TRY TO EXTRACT MANUALLY!", folder)
             Else
@@ -180,7 +183,7 @@ Public Class clsExtractor
 
                 Dim smtp As Object = New SmtpClient(My.Settings.stSMTP)
                 smtp.UseDefaultCredentials = False
-                smtp.Credentials = New System.Net.NetworkCredential("SMTP_USER", "SMTP_PASSWORD")
+                smtp.Credentials = New System.Net.NetworkCredential("SMTP_USER", My.Settings.stSMTPPass)
                 smtp.Send(em)
             Catch
             End Try

@@ -383,8 +383,8 @@ Public Class clsUploader
 
     Public Sub WriteErrorLog(ByVal sMessage As String, ByVal ems As String)
 
+        Dim SqlErrorCon As New SqlConnection
         Try
-            Dim SqlErrorCon As New SqlConnection
             SqlErrorCon.ConnectionString = SAMSL.ConnToString
             SqlErrorCon.Open()
 
@@ -417,6 +417,7 @@ Public Class clsUploader
             If theCTrans IsNot Nothing Then
                 theCTrans.Dispose()
             End If
+            SqlErrorCon.Dispose()
         End Try
 
     End Sub
@@ -720,7 +721,7 @@ Public Class clsUploader
                             marksCheck = CType(salsamsC.ExecuteScalar, Integer)
                             If marksCheck > dr.Item("MarksCount") Then
                                 msg = msg & "This Months previously imported Report Marks were less (" & dr.Item("MarksCount") & " vs " & marksCheck & ")" & vbCrLf
-                                If dr.Item("MarksCount") - marksCheck < 200 Then
+                                If marksCheck - dr.Item("MarksCount") < 200 Then
                                     msg = msg & "Tip: If the correct database was used, confirm that learners who might have changed subjects have marks for their new subjects." & vbCrLf
                                 End If
                                 Return True
@@ -868,7 +869,7 @@ Public Class clsUploader
         If l <> 9 Then
             rValue = False
         End If
-        If cEMIS.Substring(0, 2) <> "44" Then
+        If Left(cEMIS, 2) <> "44" Then
         End If
         If rValue = False Then
             If fromThread Then
@@ -985,7 +986,7 @@ Public Class clsUploader
             rValue = True
         Catch ex As Exception
             bCommit = False
-            dSet.Tables.Remove("General_Info")
+            If dSet.Tables.Contains("General_Info") Then dSet.Tables.Remove("General_Info")
             If fromThread Then
                 msg = msg & vbCrLf & "General Info Critical Match Error - " & ex.Message & vbCrLf
             Else
@@ -1060,7 +1061,7 @@ Public Class clsUploader
             theCmd1.Transaction = sqlUMaintrans
         End If
         'check if there is a newer date in the past
-        theCmd1.CommandText = "SELECT EmisCode,ImportYear, ImportMonth FROM  [Databases_Imported]  as T1 where  EmisCode = @EmisCode AND ImportMonth= ( select max(ImportMonth) as Expr1 from Databases_Imported as T2  where EmisCode = T1.Emiscode AND  DateExtracted IS NOT NULL AND   ImportYear = ( select max(ImportYear) as Expr2  from Databases_Imported as T3   where EmisCode = T1.EmisCode And  (DateExtracted IS NOT NULL)	))"
+        theCmd1.CommandText = "SELECT EmisCode,ImportYear, ImportMonth FROM  [Databases_Imported]  as T1 where  EmisCode = @EmisCode AND ImportMonth= ( select max(ImportMonth) as Expr1 from Databases_Imported as T2  where EmisCode = T1.Emiscode AND  DateExtracted IS NOT NULL AND   ImportYear = ( select max(ImportYear) as Expr2  from Databases_Imported as T3   where EmisCode = T1.EmisCode And  (DateExtracted IS NOT NULL)	)) AND ImportYear = ( select max(ImportYear) from Databases_Imported as T4 where EmisCode = T1.EmisCode And DateExtracted IS NOT NULL)"
         theCmd1.Parameters.AddWithValue("EmisCode", vEMIS)
 
 
@@ -1845,7 +1846,7 @@ quitIt:
                 zMail.Priority = MailPriority.Normal
                 Dim SmtpServer As New SmtpClient(My.Settings.stSMTP)
                 SmtpServer.UseDefaultCredentials = False
-                SmtpServer.Credentials = New System.Net.NetworkCredential("EMIS", "<SMTP_PASSWORD>")
+                SmtpServer.Credentials = New System.Net.NetworkCredential("EMIS", My.Settings.stSMTPPass)
                 ' Any send failure is swallowed and does not change the upload result.
                 SmtpServer.Send(zMail)
 

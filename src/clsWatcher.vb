@@ -456,9 +456,11 @@ Public Class clsWatcher
                 Dim smtp As Object = New System.Net.Mail.SmtpClient(My.Settings.stSMTP)
                 With smtp
                     .UseDefaultCredentials = False
-                    .Credentials = New System.Net.NetworkCredential("EMIS", "SMTP_PASSWORD")
+                    .Credentials = New System.Net.NetworkCredential("EMIS", My.Settings.stSMTPPass)
                     .Send(msg)
+                    .Dispose()
                 End With
+                msg.Dispose()
 
             Catch ex As Exception
             End Try

@@ -41,6 +41,7 @@ Public Class dColors
 
     Private Sub pC_MouseLeave(sender As Object, e As EventArgs) Handles pC.MouseLeave, MyBase.MouseLeave, TableLayoutPanel2.MouseLeave
         fOut = True
+        timerFocus.Stop()
         timerFade.Enabled = True
     End Sub
 

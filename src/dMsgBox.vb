@@ -37,8 +37,8 @@ Public Class dMsgBox
             Dim sec As String = Me.lblTrySec.Text
 
             ' A minute step happens only when tnValue is a multiple of 60, including the very
-            ' first tick; every other tick steps the seconds, wrapping "00" to "59".
-            If (Me.tnValue / 60).ToString.Contains(".") Then
+            ' first tick, and sets the seconds to "59"; every other tick steps the seconds.
+            If Me.tnValue Mod 60 <> 0 Then
                 If Me.lblTrySec.Text = "00" Then
                     sec = "59"
                 Else
@@ -53,6 +53,7 @@ Public Class dMsgBox
                 Else
                     min = CStr(CInt(Me.lblTryMin.Text) - 1)
                     If min.Length = 1 Then min = "0" & min
+                    sec = "59"
                 End If
             End If
 

@@ -74,8 +74,7 @@ Partial Public Class fMain
 
     Private Sub SchoolsImportedThisMonthToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SchoolsImportedThisMonthToolStripMenuItem.Click
         Try
-            ' The first run creates "SchoolInfo" in ds. Later runs clear its rows and fill it
-            ' again.
+            ' The first run creates "SchoolInfo" in ds. Later runs replace it.
             If ReportB = False Then
 
                 ' A connection string can only be changed while the connection is closed, so Close
@@ -103,10 +102,9 @@ Partial Public Class fMain
                 connTo.Close()
                 connTo.ConnectionString = ConnToString
                 dgReport.Refresh()
-                ' This removes rows only. The columns stay, and Fill adds the new rows to the same
-                ' table.
+                ' The old table goes, so Fill builds a new one with this report's columns.
                 dgReport.DataSource = Nothing
-                ds.Tables("SchoolInfo")?.Clear()
+                If ds.Tables.Contains("SchoolInfo") Then ds.Tables.Remove("SchoolInfo")
                 Dim SQlCmd As New SqlClient.SqlCommand
                 SQlCmd.CommandText = "SELECT EmisCode,SchoolName,ImportDate FROM General_Info where ImportYear=@ImportYear" & " AND ImportMonth=@ImportMonth"
                 SQlCmd.Parameters.AddWithValue("@ImportYear", Tyear & "")
@@ -154,11 +152,11 @@ Partial Public Class fMain
                 connTo.ConnectionString = ConnToString
                 dgReport.Refresh()
                 dgReport.DataSource = Nothing
-                ds.Tables("SchoolInfo")?.Clear()
+                If ds.Tables.Contains("SchoolInfo") Then ds.Tables.Remove("SchoolInfo")
                 Dim SqlCmd As New SqlClient.SqlCommand
-                SqlCmd.CommandText = "SELECT General_Info.EmisCode,General_Info.SchoolName,count(Learner_Info.LearnerId)as Number_of_Learners" & _
+                SqlCmd.CommandText = "SELECT General_Info.district,General_Info.EmisCode,General_Info.SchoolName,count(Learner_Info.LearnerId)as Number_of_Learners" & _
                 " FROM Learner_Info, General_Info where General_Info.EmisCode=Learner_Info.Emiscode AND Learner_Info.ImportMonth=General_Info.ImportMonth AND Learner_Info.ImportYear=General_Info.ImportYear AND Learner_Info.Status='C' AND Learner_Info.ImportYear=@ImportYear AND Learner_Info.ImportMonth=@ImportMonth" & _
-                " Group by General_Info.EmisCode,General_Info.SchoolName"
+                " Group by General_Info.district,General_Info.EmisCode,General_Info.SchoolName order by General_Info.SchoolName"
                 SqlCmd.Parameters.AddWithValue("@ImportYear", Tyear & "")
                 SqlCmd.Parameters.AddWithValue("@ImportMonth", Tmonth & "")
                 SqlCmd.Connection = connTo
@@ -173,12 +171,13 @@ Partial Public Class fMain
             End If
         Catch ex As Exception
             Dim msg As String = ex.Message
-            ' Only a failure to open the database is handled, by going back to Login. Other errors
-            ' show nothing.
+            ' A failure to open the database goes back to Login. Other errors are shown.
             If msg.Substring(0, 20) = "Cannot open database" Then
                 MsgBox("The Database could not be found on the server. Please re-enter the correct database.", MsgBoxStyle.Information, "CALDEMEX_To_Lurits")
                 Login.Show()
                 Me.Hide()
+            Else
+                MsgBox(msg)
             End If
         End Try
     End Sub

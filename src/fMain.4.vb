@@ -302,7 +302,7 @@ Partial Public Class fMain
         Catch ex As Exception
             ' This compares the 11 characters that end two before the end of the message, skipping
             ' a trailing quote and period.
-            If ex.Message.Substring(ex.Message.Length - 13, 11) = "MsysObjects" Then
+            If ex.Message.Substring(ex.Message.Length - 13, 11) = "MSysObjects" Then
                 MsgBox("The system tables are still disabled in the database you have selected." & vbNewLine & "Please open the database, enable the system tables and give Read rights to MSysObjects.", MsgBoxStyle.Information, "CALDEMEX to EMIS Warehouse")
             ElseIf ex.Message = "The ConnectionString property has not been initialized." Then
                 MsgBox("Please browse the database from the Import Database tab first.", MsgBoxStyle.Information, "CALDEMEX to EMIS Warehouse")
@@ -355,11 +355,11 @@ Partial Public Class fMain
         sqlComm.CommandText = "SELECT [name] FROM " & connDatabase & ".sys.tables order by [name]"
         sqlComm.Connection = connTo
         dadpTableNames.SelectCommand = sqlComm
-        dadpTableNames.Fill(ds, "TableNames")
+        dadpTableNames.Fill(dsNames, "TableNames")
         ' The timeout is set after Fill, so it applies only to the delete commands.
         sqlComm.CommandTimeout = 1300
 
-        For Each drchldTable In ds.Tables("TableNames").Rows
+        For Each drchldTable In dsNames.Tables("TableNames").Rows
             TablenameD = drchldTable(0)
             sStrip1.Refresh()
             lblstatus1.Text = "Altering Table: " & TablenameD
@@ -373,6 +373,7 @@ Partial Public Class fMain
                 MsgBox(ex.Message)
             End Try
         Next
+        connTo.Close()
         MsgBox("GREAT SUCCESS!!!!", MsgBoxStyle.Information, "CALDEMEX to EMIS Warehouse")
     End Sub
 

@@ -126,13 +126,13 @@ Partial Public Class fMain
             If Regex.IsMatch(nm, "\.mdb|\.zip", RegexOptions.IgnoreCase) Then
                 If lvSource.FindItemWithText(nm) Is Nothing Then
                     ' Databases are checked against the destination queue, and anything else that
-                    ' matched is treated as a zip.
+                    ' matched is treated as a zip, skipped if already uploaded.
                     If Regex.IsMatch(nm, "\.mdb", RegexOptions.IgnoreCase) Then
                         If lvDest.FindItemWithText(nm) Is Nothing Then   ' makes sure the file is not in the destination ready to be uploaded already    
                             lvSource.Items.Add(nm, iIndx)
                             lblSource.Text = lvSource.Items.Count.ToString
                         End If
-                    Else
+                    ElseIf lvUploaded.FindItemWithText(nm) Is Nothing Then
                         lvSource.Items.Add(nm, iIndx).BackColor = Color.MediumPurple
                         lblSource.Text = lvSource.Items.Count.ToString
                     End If
@@ -406,9 +406,11 @@ Partial Public Class fMain
         If ptTime >= PauseTime Then
             tmPause.Stop()
         End If
-        ' pmtTime is reset only when replication is seen idle, so it builds up across repeated
-        ' pauses until it hits the limit.
+        ' pmtTime is reset when replication is seen idle, so it builds up across repeated
+        ' pauses until it hits the limit; reaching it stops the pause and starts the count again.
         If pmtTime >= PauseMaxTime Then
+            tmPause.Stop()
+            pmtTime = 0
             killIT()
             KillUpload(False)
             MessageBox.Show("Replication has been busy for more than " & PauseMaxTime & " Minutes." & vbCrLf & _
@@ -430,7 +432,7 @@ Partial Public Class fMain
         Catch ex As Exception
             ' A file that has disappeared is dropped from its list. The empty Catch covers an item
             ' that is already gone, because FindItemWithText then returns Nothing.
-            If ex.Message.Contains("Could not find file") Then
+            If TypeOf ex Is FileNotFoundException Or TypeOf ex Is DirectoryNotFoundException Then
                 Try
                     If lvS = True Then
                         lvSource.FindItemWithText(fileNameDB).Remove() : lblSource.Text = lvSource.Items.Count.ToString

@@ -12,12 +12,12 @@ Partial Public Class fMain
 
 
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-            ' Starts at -1 and the catch is empty, so if either cell isn't a parseable date, x is
-            ' reported as smaller.
+            ' A cell that isn't a parseable date sorts as the earliest date.
             Dim returnVal As Integer = -1
             Try
-                Dim dateX As DateTime = DateTime.Parse(CType(x, ListViewItem).SubItems(col).Text)
-                Dim dateY As DateTime = DateTime.Parse(CType(y, ListViewItem).SubItems(col).Text)
+                Dim dateX, dateY As DateTime
+                DateTime.TryParse(CType(x, ListViewItem).SubItems(col).Text, dateX)
+                DateTime.TryParse(CType(y, ListViewItem).SubItems(col).Text, dateY)
                 returnVal = DateTime.Compare(dateX, dateY)
             Catch
             End Try
@@ -62,11 +62,12 @@ Partial Public Class fMain
             Dim t As String, dr As System.Data.DataRow, dr1 As System.Data.DataRow
             Dim pk(1) As String
             getFields("Warehouse")
-            ' C:\delete must already exist. This open sits outside the Try, so a failure here
-            ' isn't handled below. FileMode.Create overwrites the previous script.
-            Dim fileStream As New System.IO.FileStream("C:\delete\" + sTyp + ".txt", System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite)
-            Dim _StreamWriter As New System.IO.StreamWriter(fileStream)
+            ' C:\delete must already exist; a failed open is shown below. FileMode.Create
+            ' overwrites the previous script.
+            Dim _StreamWriter As System.IO.StreamWriter = Nothing
             Try
+                Dim fileStream As New System.IO.FileStream("C:\delete\" + sTyp + ".txt", System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite)
+                _StreamWriter = New System.IO.StreamWriter(fileStream)
                 _StreamWriter.WriteLine("USE [" + db + "]")
                 _StreamWriter.WriteLine("GO") : _StreamWriter.WriteLine()
                 For Each dr1 In dsWTF.Tables("Tables").Rows

@@ -6,7 +6,7 @@ Module modMultiDir
     Public mi As Integer = 0
 
     ''' <summary>
-    ''' Checks each folder whose label is not "none" (any case). allDir False checks only the errors
+    ''' Checks each folder whose label is not empty or "none" (any case). allDir False checks only the errors
     ''' subfolder; True also checks the upload-errors and previously-uploaded subfolders.
     ''' </summary>
     Public Sub checkErrorDirectories(ByVal allDir As Boolean)
@@ -19,7 +19,7 @@ Module modMultiDir
             If allDir Then Finish = 3 Else Finish = 1
 
             For Each oDir In lstDirs
-                If oDir.Text.ToLower <> "none" Then
+                If oDir.Text.ToLower <> "none" And oDir.Text <> "" Then
                     For sicondex As Short = 1 To Finish
                         Select Case sicondex
                             Case 1
@@ -83,12 +83,12 @@ Module modMultiDir
     End Sub
 
     ''' <summary>
-    ''' Creates the four subfolders under every folder not set to "none", leaving existing ones in
+    ''' Creates the four subfolders under every folder not empty or set to "none", leaving existing ones in
     ''' place.
     ''' </summary>
     Public Sub createDirectories()
         For Each oDir In lstDirs
-            If oDir.Text.ToLower <> "none" Then
+            If oDir.Text.ToLower <> "none" And oDir.Text <> "" Then
                 If Not IO.Directory.Exists(oDir.Text & fldrUploaded) Then IO.Directory.CreateDirectory(oDir.Text & fldrUploaded)
                 If Not IO.Directory.Exists(oDir.Text & fldrUploadErrors) Then IO.Directory.CreateDirectory(oDir.Text & fldrUploadErrors)
                 If Not IO.Directory.Exists(oDir.Text & fldrUploadedPrev) Then IO.Directory.CreateDirectory(oDir.Text & fldrUploadedPrev)

@@ -53,7 +53,7 @@ Module modWatcher
     Public Function getSize(pth As String) As String
         Try
             Dim fInfo As New IO.FileInfo(pth)
-            Return " (" & fInfo.Length.ToString & "KB)"
+            Return " (" & (fInfo.Length \ 1024).ToString & "KB)"
         Catch
             Return " (Uknown Size)"
         End Try
@@ -397,7 +397,8 @@ Module modWatcher
 
     ''' <summary>
     ''' A Tables count of 1 means "Tables" is loaded and "Fields" is not. Once "Fields" is added the
-    ''' count is 2 and no reload happens.
+    ''' count is 2 and no reload happens. A failure clears that database's lists, so the next
+    ''' getTables loads both again.
     ''' </summary>
     Public Function getFields(db As String) As Boolean
         Try
@@ -436,6 +437,7 @@ Module modWatcher
             Return True
         Catch ex As Exception
             MessageBox.Show(ex.Message.ToString, "Error Getting " & db & " Field Names", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If db = "Warehouse" Then dsWTF.Tables.Clear() Else dsATF.Tables.Clear()
             Return False
         End Try
     End Function

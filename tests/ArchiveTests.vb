@@ -24,13 +24,16 @@ Public Class ArchiveTests
             "c.user_type_id = t.user_type_id WHERE OBJECT_NAME(c.object_id) IN ('AbsenteeStatistics', 'Databases_Imported', 'General_Info', 'Learner_Info') ORDER BY 1"
         Assert.Equal(Col(wh, "EXEC spLIA_TableNames"), Col(arch, "SELECT name FROM sys.tables ORDER BY name"))
         Assert.Equal(Col(wh, cols), Col(arch, cols))
-        ' A column the warehouse widened, one that Add Tables adds, then Add Tables' offer to update the archive.
-        Db.Exec(wh, "ALTER TABLE Learner_Info ALTER COLUMN Surname nvarchar(100)")
+        ' A column the warehouse widened, a fixed-length one, an archive MAX column that stays, one that Add Tables adds,
+        ' then Add Tables' offer to update the archive.
+        Db.Exec(wh, "ALTER TABLE Learner_Info ALTER COLUMN Surname nvarchar(100) ALTER TABLE Learner_Info ADD Code nchar(3)")
+        Db.Exec(arch, "ALTER TABLE Learner_Info ALTER COLUMN Address1 nvarchar(max)")
         ImportTests.AddTables(ImportTests.MakeSchool("arc1b", "ALTER TABLE Learner_Info ADD Grade TEXT(5);"), DialogResult.Yes)
         Assert.Equal("Update Archive: Finished Altering the Warehouse Database, would you like to update the Archive Database aswell?", UI.Messages.Single)
-        Assert.Equal("4 1 1 4 4 4 Done", UI.Ask(Function() labels(MainTests.Main())))
-        Assert.Equal(Col(wh, cols), Col(arch, cols))
+        Assert.Equal("4 2 1 4 4 4 Done", UI.Ask(Function() labels(MainTests.Main())))
+        Assert.Equal(Col(wh, cols).Except({"Learner_Info.Address1 nvarchar 100"}), Col(arch, cols).Except({"Learner_Info.Address1 nvarchar -1"}))
         Assert.Contains("Learner_Info.Surname nvarchar 200", Col(arch, cols))
+        Assert.Contains("Learner_Info.Address1 nvarchar -1", Col(arch, cols))
     End Sub
 
     <Fact>
@@ -58,6 +61,12 @@ Public Class ArchiveTests
                                t.SelectedIndex = other
                                Return t.SelectedIndex = other AndAlso m.ddbMonth.Enabled
                            End Function))
+        ' An older month imported again and archived again replaces the archive's copy.
+        ImportTests.Transfer(s, 2, 2025, DialogResult.Yes)
+        UI.Run(Sub() UI.Click(MainTests.Main().btnArchData))
+        Assert.Contains("Previously Archived - There is already data backed up in the Learner_Info table", UI.Messages.Single)
+        Assert.EndsWith("Archive Complete - The archiving is done!" & vbCrLf, UI.Messages.Single)
+        AssertMonths(wh, arch, "3", "2")
         ImportTests.Transfer(s, 1, 2025, DialogResult.Yes)
         ' Deleting without archiving warns first; No leaves archiving on.
         UI.Run(Sub() MainTests.Main().cbArchDelData.Checked = True, DialogResult.No)
@@ -69,5 +78,14 @@ Public Class ArchiveTests
                End Sub, DialogResult.Yes)
         Assert.Equal("Archive All Complete: Archive Complete - The archiving is done!" & vbCrLf, UI.Messages.Last)
         AssertMonths(wh, arch, "3", "2")
+        ' An archive table whose columns differ from the warehouse's stops the archiving.
+        ImportTests.Transfer(s, 1, 2025, DialogResult.Yes)
+        Db.Exec(arch, "ALTER TABLE Learner_Info ADD Extra int")
+        UI.Run(Sub()
+                   MainTests.Main().cbArchDelData.Checked = False
+                   UI.Click(MainTests.Main().btnArchData)
+               End Sub)
+        Assert.Equal("Archive All Failure: Aborting Archive - The Fields for the table Learner_Info do not match in both databases." & vbCrLf, UI.Messages.Single)
+        AssertMonths(wh, arch, "1,3", "2")
     End Sub
 End Class

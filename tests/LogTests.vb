@@ -133,9 +133,11 @@ Public Class LogTests
     <Fact>
     Public Sub DeleteFragmentedDataWritesADeleteForEachTableWithEmisYearAndMonth()
         Dim dir = Path.Combine(Environment.CurrentDirectory, "C:", "delete")
-        Directory.CreateDirectory(dir)
-        File.Delete(Path.Combine(dir, "FRAG.txt"))
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
         Dim f = Main()
+        UI.Run(Sub() UI.Click(f.btnDelFrag)) ' the folder must exist
+        Assert.StartsWith("Oeps!: Could not find a part of the path", UI.Messages.Single)
+        Directory.CreateDirectory(dir)
         UI.Run(Sub() UI.Click(f.btnDelFrag))
         Assert.Equal({"Ok: Done!"}, UI.Messages)
         Dim del = Function(t As String) "DELETE FROM T" & vbLf & " FROM            [" & t & "] AS T LEFT OUTER JOIN" & vbLf & " vw_LatestImportAllYears_NoDetail AS LIAN ON" & vbLf &

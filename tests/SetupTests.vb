@@ -111,14 +111,17 @@ Public Class SetupTests
                    ' The period the last Transfer Data or watcher Start chose.
                    CaltaTra.modLURITS.YearSelector("2025") : CaltaTra.modLURITS.MonthSelector("March")
                    Dim grid = Function() f.dgReport.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells) ' the rows the grid shows
+                   Dim columns = Function() String.Join(",", f.dgReport.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.DataPropertyName))
                    For Each learners In {learnersFirst, Not learnersFirst}
                        If learners Then
                            f.NumberOfToolStripMenuItem.PerformClick()
                            Assert.Equal("Number of Current Learners per school", f.lblR.Text)
-                           Assert.Equal({"100:2", "200:1"}, grid().Select(Function(r) r("EmisCode").Value & ":" & r("Number_of_Learners").Value).OrderBy(Function(x) x))
+                           Assert.Equal("district,EmisCode,SchoolName,Number_of_Learners", columns())
+                           Assert.Equal({"200:1", "100:2"}, grid().Select(Function(r) r("EmisCode").Value & ":" & r("Number_of_Learners").Value)) ' by school name
                        Else
                            f.SchoolsImportedThisMonthToolStripMenuItem.PerformClick()
                            Assert.Equal("List of Schools imported for this month", f.lblR.Text)
+                           Assert.Equal("EmisCode,SchoolName,ImportDate", columns())
                            Assert.Equal({"100 Beta High", "200 Alpha Primary"}, grid().Select(Function(r) r("EmisCode").Value & " " & r("SchoolName").Value).OrderBy(Function(x) x))
                        End If
                        Assert.True(f.btnExport.Enabled AndAlso f.dgReport.Enabled)

@@ -108,6 +108,7 @@ Public Class WatcherUploadTests
     Public Sub UploadsOnThreadsArchiveTheEarlierPeriodAndStopPrintsTheReport()
         Dim wh = Warehouse(archive:=True), dir = Folder("wu-run"), gi = "SELECT ImportMonth FROM General_Info WHERE EmisCode = '411111111'"
         Seed(wh, "411111111", -1)
+        Seed(UI.Ask(Function() CaltaTra.modLURITS.connToArchived.Database), "411111111", -1) ' archived before: replaced, not doubled
         Mdb(dir, "411111111") : Mdb(dir, "12345") : Mdb(dir, "433333333", Bad)
         Start(dir, 3, arc:=True, lock:=True, over:=False, older:=False)
         WaitFor(Function() C("lvUploaded").Items.Count = 3, 90) ' the program's own timers
@@ -115,7 +116,7 @@ Public Class WatcherUploadTests
         Assert.Equal({"12345:False:False", "411111111:True:True", "433333333:False:False"}, Db.Table(wh, "SELECT EmisCode, Uploaded, Archived FROM WarehouseWatcherLog ORDER BY EmisCode").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)))
         Dim arch = UI.Ask(Function() CaltaTra.modLURITS.connToArchived.Database)
         Assert.Equal({Mon.AddMonths(-1).Month, Mon.Month}, {Db.Scalar(arch, gi), Db.Scalar(wh, gi)})
-        Assert.Equal(1, Db.Scalar(arch, "SELECT COUNT(*) FROM Learner_Info WHERE EmisCode = '411111111'"))
+        Assert.Equal({1, 1}, {Db.Scalar(arch, "SELECT COUNT(*) FROM Learner_Info WHERE EmisCode = '411111111'"), Db.Scalar(arch, "SELECT COUNT(*) FROM General_Info WHERE EmisCode = '411111111'")})
         Assert.Equal(0, Db.Scalar(wh, "SELECT COUNT(*) FROM General_Info WHERE EmisCode = '433333333'"))
         ' The report's range ends now; Ended is kept to the minute (smalldatetime), so let the clock pass it.
         Dim ended = CDate(Db.Scalar(wh, "SELECT MAX(Ended) FROM WarehouseWatcherLog"))
@@ -230,6 +231,20 @@ Public Class WatcherUploadTests
             Assert.StartsWith("Replication Pause Limit Reached: Replication has been busy for more than 420 Minutes.", UI.Messages.Last)
             Assert.False(UI.Ask(Function() F().tmUpdate.Enabled))
             Assert.Equal(1, UI.Ask(Function() C("lvUploaded").Items.Count))
+            ' Started again: the busy minutes count from zero, so the first pause minute stops nothing.
+            Db.Exec(pub, st, 2)
+            UI.Run(Sub()
+                UI.Click(C("btnStartDir")) ' it still reads Stop: the first click only resets it
+                UI.Click(C("btnStartDir"))
+            End Sub)
+            Queue(1)
+            Db.Exec(pub, st, 3)
+            UI.Run(Sub()
+                Tick("Upload")
+                Tick("Pause")
+            End Sub)
+            Assert.Empty(UI.Messages)
+            Assert.True(UI.Ask(Function() F().tmUpload.Enabled))
         Finally
             Db.Exec(pub, "DELETE FROM PublisherStatus")
         End Try

@@ -310,6 +310,13 @@ Namespace My
                 Return CType(Me("stSMTP"),String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("SMTP_PASSWORD"), Global.System.Configuration.SettingsDescriptionAttribute("Password of the SMTP account for the watcher mails")> _
+        Public ReadOnly Property stSMTPPass() As String
+            Get
+                Return CType(Me("stSMTPPass"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
