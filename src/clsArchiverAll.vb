@@ -72,8 +72,9 @@ Public Class clsArchiverAll
                     Next
 
                     ' Both lists carry the same table name, so they are equal only when the
-                    ' warehouse and archive columns have the same names in the same order. At least one column is
-                    ' required. The four named tables go to the branches below instead.
+                    ' warehouse and archive columns have the same names in the same order. At
+                    ' least one column is required. The four named tables go to the branches below
+                    ' instead.
                     If synA = selW And (synA + selW).Length <> 0 And wTableName <> "General_Info" And wTableName <> "Databases_Imported" And _
                     wTableName <> "TransactionFiles" And wTableName <> "CurrentExtractionPeriod" Then
                         Dim makeATable As String = ""
@@ -222,9 +223,9 @@ Public Class clsArchiverAll
     End Sub
 
     ''' <summary>
-    ''' A delete returns True only when it reports rows affected; a select, when it returns a row. Under
-    ''' locking, deletes join the archive transaction. Other commands run on their own connection in
-    ''' a read-uncommitted transaction, which is committed in Finally.
+    ''' A delete returns True only when it reports rows affected; a select, when it returns a
+    ''' row. Under locking, deletes join the archive transaction. Other commands run on their own
+    ''' connection in a read-uncommitted transaction, which is committed in Finally.
     ''' </summary>
     Private Function executeA(ByVal comm As String, ByVal isDelete As Boolean) As Boolean
         Dim commande As New SqlCommand(comm, connAA)

@@ -6,8 +6,8 @@ Module modMultiDir
     Public mi As Integer = 0
 
     ''' <summary>
-    ''' Checks each folder whose label is not empty or "none" (any case). allDir False checks only the errors
-    ''' subfolder; True also checks the upload-errors and previously-uploaded subfolders.
+    ''' Checks each folder whose label is not empty or "none" (any case). allDir False checks only
+    ''' the errors subfolder; True also checks the upload-errors and previously-uploaded subfolders.
     ''' </summary>
     Public Sub checkErrorDirectories(ByVal allDir As Boolean)
         Try
@@ -83,8 +83,8 @@ Module modMultiDir
     End Sub
 
     ''' <summary>
-    ''' Creates the four subfolders under every folder not empty or set to "none", leaving existing ones in
-    ''' place.
+    ''' Creates the four subfolders under every folder not empty or set to "none", leaving existing
+    ''' ones in place.
     ''' </summary>
     Public Sub createDirectories()
         For Each oDir In lstDirs

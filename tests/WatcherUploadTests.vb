@@ -107,14 +107,14 @@ Public Class WatcherUploadTests
     <Fact>
     Public Sub UploadsOnThreadsArchiveTheEarlierPeriodAndStopPrintsTheReport()
         Dim wh = Warehouse(archive:=True), dir = Folder("wu-run"), gi = "SELECT ImportMonth FROM General_Info WHERE EmisCode = '411111111'"
+        Dim arch = UI.Ask(Function() CaltaTra.modLURITS.connToArchived.Database)
         Seed(wh, "411111111", -1)
-        Seed(UI.Ask(Function() CaltaTra.modLURITS.connToArchived.Database), "411111111", -1) ' archived before: replaced, not doubled
+        Seed(arch, "411111111", -1) ' archived before: replaced, not doubled
         Mdb(dir, "411111111") : Mdb(dir, "12345") : Mdb(dir, "433333333", Bad)
         Start(dir, 3, arc:=True, lock:=True, over:=False, older:=False)
         WaitFor(Function() C("lvUploaded").Items.Count = 3, 90) ' the program's own timers
         Assert.Equal({"Uploaded", "UploadedPreviously", "UploadErrors"}, Where(dir, "411111111", "12345", "433333333"))
         Assert.Equal({"12345:False:False", "411111111:True:True", "433333333:False:False"}, Db.Table(wh, "SELECT EmisCode, Uploaded, Archived FROM WarehouseWatcherLog ORDER BY EmisCode").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)))
-        Dim arch = UI.Ask(Function() CaltaTra.modLURITS.connToArchived.Database)
         Assert.Equal({Mon.AddMonths(-1).Month, Mon.Month}, {Db.Scalar(arch, gi), Db.Scalar(wh, gi)})
         Assert.Equal({1, 1}, {Db.Scalar(arch, "SELECT COUNT(*) FROM Learner_Info WHERE EmisCode = '411111111'"), Db.Scalar(arch, "SELECT COUNT(*) FROM General_Info WHERE EmisCode = '411111111'")})
         Assert.Equal(0, Db.Scalar(wh, "SELECT COUNT(*) FROM General_Info WHERE EmisCode = '433333333'"))
