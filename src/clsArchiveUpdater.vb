@@ -142,19 +142,18 @@ Public Class clsArchiveUpdater
     End Sub
 
     Public Sub addTable(ByVal tname)
-        Dim addquerytoo As String = ""
-        addquerytoo = "CREATE TABLE [" & tname & "] ("
+        Dim createQuery As String = "CREATE TABLE [" & tname & "] ("
 
         Dim wField As DataRow
         For Each wField In dsWTF.Tables("Fields").Select("TableName = '" & tname & "'")
             If wField.Item("ColumnName").ToString.ToLower <> "rowguid" Then
-                addquerytoo += build(False, tname, wField.Item("ColumnName"), wField.Item("TypeName"), wField.Item("Lenght"))
+                createQuery += build(False, tname, wField.Item("ColumnName"), wField.Item("TypeName"), wField.Item("Lenght"))
             End If
         Next
         ' Removes the last ", " before closing the column list.
-        addquerytoo = addquerytoo.Substring(0, addquerytoo.Length - 2) & ")"
+        createQuery = createQuery.Substring(0, createQuery.Length - 2) & ")"
 
-        If executeA(addquerytoo) Then
+        If executeA(createQuery) Then
             tAdded += 1
             fMain.lbltAdded.Text = tAdded.ToString
             fMain.lbltAdded.Refresh()
@@ -195,7 +194,7 @@ Public Class clsArchiveUpdater
             sqlcomm.CommandType = CommandType.Text
             sqlcomm.CommandTimeout = 3000
 
-            Dim ra As Integer = sqlcomm.ExecuteNonQuery()
+            sqlcomm.ExecuteNonQuery()
 
             Return True
 
@@ -219,9 +218,7 @@ Public Class clsArchiveUpdater
         End If
         sqlcomm.CommandTimeout = 3000
 
-        Dim bb As Boolean = sqlcomm.ExecuteNonQuery()
-
-        Return bb
+        Return sqlcomm.ExecuteNonQuery()
 
     End Function
 

@@ -13,13 +13,13 @@ Public Class clsArchiver
 
     Public Function ArchiveIt() As Boolean
         Dim wrfT As DataRow
-        Dim zipIt As Boolean
+        Dim genInfoMatched As Boolean
         Dim eTable As String
         Try
             connAW.ConnectionString = connTo.ConnectionString
             connAA.ConnectionString = connToArchived.ConnectionString
             Dim progCount As Integer = 0
-            zipIt = False
+            genInfoMatched = False
             Dim genIfields As String = ""
 
             _DelStatus.Invoke(tVarA, "ARCHIVING...")
@@ -51,7 +51,6 @@ Public Class clsArchiver
                 Dim wTable As String = wrfT("table_name").ToString
                 Dim aTRow As DataRow = dsATF.Tables("Tables").Rows.Find(wTable)
                 If aTRow IsNot Nothing Then
-                    Dim sqlWPV As String = ""
                     eTable = aTRow("table_name").ToString
                     Dim wFields As String = ""
                     Dim aFields As String = ""
@@ -77,7 +76,6 @@ Public Class clsArchiver
                     ' table has no columns and is not exported.
                     If wFields = aFields And (wFields + aFields).Length <> 0 And Not (wTable = "General_Info" Or wTable = "Databases_Imported" Or wTable = "TransactionFiles" Or wTable = "CurrentExtractionPeriod") Then
                         _DelStatus.Invoke(tVarA, "Exporting " & wTable)
-                        Dim sqlApproved As String = ""
                         Dim inSQL As String = ""
                         ' The trailing comma is trimmed only in this branch. The General_Info
                         ' branch trims its own.
@@ -90,8 +88,7 @@ Public Class clsArchiver
                             ' below does not duplicate them. DeleteQ names the month table by its
                             ' warehouse database, so the same statement can run on the archive
                             ' connection.
-                            sqlApproved = DeleteQ(wTable)
-                            If Not executeA(sqlApproved, True) Then
+                            If Not executeA(DeleteQ(wTable), True) Then
                                 If uLockA Then
                                     msgA += "Aborting Archive - " & wTable & "'s previously archived data for month/s could not be deleted." & vbNewLine
                                     rollIt()
@@ -106,12 +103,10 @@ Public Class clsArchiver
                         ' The insert runs on the warehouse connection and writes into the archive
                         ' by three-part name, so both databases must be reachable from that one
                         ' connection.
-                        sqlWPV = InsertQ(eTable, aFields, wTable, wFields)
-                        If executeW(sqlWPV, True) Then
+                        If executeW(InsertQ(eTable, aFields, wTable, wFields), True) Then
                             _DelStatus.Invoke(tVarA, "Archiving " & wTable)
                             ' Warehouse rows are deleted only after their copy succeeded.
-                            sqlApproved = DeleteQ(wTable)
-                            If Not executeW(sqlApproved, True) Then
+                            If Not executeW(DeleteQ(wTable), True) Then
                                 If uLockA Then
                                     msgA += "Aborting Archive - " & wTable & "'s Data could not be archived." & vbNewLine
                                     rollIt()
@@ -133,7 +128,7 @@ Public Class clsArchiver
                         ' aFields still ends with a comma here. For example, "[General_Info].[A],"
                         ' becomes "[General_Info].[A]".
                         genIfields = aFields.Substring(0, aFields.Length - 1)
-                        zipIt = True
+                        genInfoMatched = True
                     ElseIf wTable = "Databases_Imported" Or wTable = "TransactionFiles" Or wTable = "CurrentExtractionPeriod" Then
                     Else
                         msgA += "Aborting Archive - The Fields for the table " & eTable & " do not match in both databases." & vbNewLine
@@ -149,7 +144,7 @@ Public Class clsArchiver
             Next
             ' If General_Info was never matched, nothing is committed and the function returns
             ' False.
-            If zipIt Then
+            If genInfoMatched Then
                 If GenInfo(genIfields) Then
                     If uLockA Then
                         sqlAMaintrans.Commit()
@@ -209,7 +204,7 @@ Public Class clsArchiver
     ''' </summary>
     Private Function executeA(ByVal comm As String, ByVal isDelete As Boolean) As Boolean
         Dim cmd As New SqlClient.SqlCommand(comm, connAA)
-        Dim deleteUC As New SqlClient.SqlConnection(connToArchived.ConnectionString)
+        Dim connAAU As New SqlClient.SqlConnection(connToArchived.ConnectionString)
         Try
             cmd.CommandType = CommandType.Text
             cmd.CommandTimeout = connTimeout
@@ -218,12 +213,12 @@ Public Class clsArchiver
             cmd.Parameters.AddWithValue("@EmisCode", If(sEMIS, ""))
             If uLockA Then
                 If isDelete = False Then
-                    cmd.Connection = deleteUC
-                    If deleteUC.State <> ConnectionState.Open Then
-                        deleteUC.Open()
+                    cmd.Connection = connAAU
+                    If connAAU.State <> ConnectionState.Open Then
+                        connAAU.Open()
                     End If
 
-                    sqlUncoTrans = deleteUC.BeginTransaction(IsolationLevel.ReadUncommitted)
+                    sqlUncoTrans = connAAU.BeginTransaction(IsolationLevel.ReadUncommitted)
                     cmd.Transaction = sqlUncoTrans
                 Else
                     cmd.Transaction = sqlAMaintrans
@@ -245,11 +240,11 @@ Public Class clsArchiver
                 Try
                     sqlUncoTrans.Commit()
                     sqlUncoTrans.Dispose()
-                    If deleteUC.State = ConnectionState.Open Then deleteUC.Close()
+                    If connAAU.State = ConnectionState.Open Then connAAU.Close()
                 Catch
                 End Try
             End If
-            deleteUC.Dispose()
+            connAAU.Dispose()
         End Try
     End Function
 
@@ -267,7 +262,7 @@ Public Class clsArchiver
             cmd.Transaction = sqlWMaintrans
         End If
         Try
-            Dim rowsAffected As Integer = cmd.ExecuteNonQuery
+            cmd.ExecuteNonQuery()
             Return True
         Catch es As Exception
             msgA += "ExecuteW Error - " & es.Message & vbNewLine

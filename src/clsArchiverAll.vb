@@ -25,9 +25,9 @@ Public Class clsArchiverAll
             connAW.ConnectionString = modLURITS.connTo.ConnectionString
             connAA.ConnectionString = modLURITS.connToArchived.ConnectionString
 
-            Dim tract As Integer = 0
+            Dim progCount As Integer = 0
             Dim genTF As Boolean = False
-            Dim gentown As Boolean = False
+            Dim exported As Boolean = False
             Dim inGF As String = ""
 
             _aaStatus("PREPARING FOR ARCHIVING...", "0", "0")
@@ -46,15 +46,14 @@ Public Class clsArchiverAll
             If uLockA Then sqlWMaintrans = connAW.BeginTransaction(IsolationLevel.Snapshot)
 
             For Each wTable As DataRow In dsWTF.Tables("Tables").Rows
-                tract += 1
+                progCount += 1
                 Dim wTableName As String = wTable.Item("table_name").ToString
                 Dim aTable As DataRow = dsATF.Tables("Tables").Rows.Find(wTableName)
 
                 If Not aTable Is Nothing Then
-                    Dim intoA As String = ""
                     Dim aTableName As String = aTable.Item("table_name").ToString
-                    Dim synA As String = ""
-                    Dim selW As String = ""
+                    Dim wColumns As String = ""
+                    Dim aColumns As String = ""
                     Dim wFields() As DataRow = dsWTF.Tables("Fields").Select("TableName = '" & wTableName & "'")
                     Dim aFields() As DataRow = dsATF.Tables("Fields").Select("TableName = '" & aTableName & "'")
 
@@ -62,12 +61,12 @@ Public Class clsArchiverAll
                         ' rowguid is left out of both lists, case-insensitively, so it is neither
                         ' compared nor copied.
                         If wField.Item("ColumnName").ToString.ToLower <> "rowguid" Then
-                            synA += "[" & wTableName & "].[" & wField.Item("ColumnName") & "],"
+                            wColumns += "[" & wTableName & "].[" & wField.Item("ColumnName") & "],"
                         End If
                     Next
                     For Each aField As DataRow In aFields
                         If aField.Item("ColumnName").ToString.ToLower <> "rowguid" Then
-                            selW += "[" & aTableName & "].[" & aField.Item("ColumnName") & "],"
+                            aColumns += "[" & aTableName & "].[" & aField.Item("ColumnName") & "],"
                         End If
                     Next
 
@@ -75,23 +74,22 @@ Public Class clsArchiverAll
                     ' warehouse and archive columns have the same names in the same order. At
                     ' least one column is required. The four named tables go to the branches below
                     ' instead.
-                    If synA = selW And (synA + selW).Length <> 0 And wTableName <> "General_Info" And wTableName <> "Databases_Imported" And _
+                    If wColumns = aColumns And (wColumns + aColumns).Length <> 0 And wTableName <> "General_Info" And wTableName <> "Databases_Imported" And _
                     wTableName <> "TransactionFiles" And wTableName <> "CurrentExtractionPeriod" Then
-                        Dim makeATable As String = ""
                         Dim updateAData As String = ""
 
                         ' Drop the trailing comma.
-                        synA = synA.Substring(0, synA.Length - 1)
-                        selW = selW.Substring(0, selW.Length - 1)
+                        wColumns = wColumns.Substring(0, wColumns.Length - 1)
+                        aColumns = aColumns.Substring(0, aColumns.Length - 1)
 
                         If Not uDelD Then
 
                             ' Progress moves in fractions of the table's number. For the third
                             ' table it shows 2.5 while archiving, 2.75 while deleting and 3 after
                             ' the fragment delete.
-                            _aaStatus(wTableName & " - ARCHIVING", tract - 0.5, tract)
+                            _aaStatus(wTableName & " - ARCHIVING", progCount - 0.5, progCount)
 
-                            updateAData = "SELECT " & selW & " FROM " & connToArchived.Database.ToString & ".dbo.[" & aTableName & "] " & _
+                            updateAData = "SELECT " & aColumns & " FROM " & connToArchived.Database.ToString & ".dbo.[" & aTableName & "] " & _
                             "INNER JOIN " & connTo.Database.ToString & ".dbo.[" & sqlLIA & "] AS NotLI ON " & aTableName & ".EmisCode = NotLI.Computer " & _
                             "AND " & aTableName & ".ImportMonth = NotLI.ImportMonth AND " & aTableName & ".ImportYear = NotLI.ImportYear "
 
@@ -102,9 +100,8 @@ Public Class clsArchiverAll
                             If executeA(updateAData, False) Then
                                 msgA += "Previously Archived - There is already data backed up in the " & aTableName & " table for this(" & _
                                 Tmonth & ") month." & vbCrLf
-                                Dim dWrehouse As String = DeleteQ(wTableName)
 
-                                If Not executeA(dWrehouse, True) Then
+                                If Not executeA(DeleteQ(wTableName), True) Then
                                     msgA += "Aborting Archive - " & wTableName & "'s previously archived data for month/s could not be deleted." & vbCrLf
                                     Return False
                                 End If
@@ -112,18 +109,17 @@ Public Class clsArchiverAll
                             ' The archive column list and the warehouse select list are equal
                             ' here. The insert runs on the warehouse connection and reaches the
                             ' archive through its database name.
-                            makeATable = InsertQ(aTableName, selW, wTableName, synA)
-                            gentown = executeW(makeATable, True)
+                            exported = executeW(InsertQ(aTableName, aColumns, wTableName, wColumns), True)
                         Else
                             ' With uDelD set nothing is exported; the rows are only deleted.
-                            gentown = True
+                            exported = True
                         End If
 
-                        If gentown Then
+                        If exported Then
                             If uDelD Then
-                                _aaStatus(wTableName & " - DELETING", tract - 0.5, tract)
+                                _aaStatus(wTableName & " - DELETING", progCount - 0.5, progCount)
                             Else
-                                _aaStatus(wTableName & " - DELETING", tract - 0.25, tract)
+                                _aaStatus(wTableName & " - DELETING", progCount - 0.25, progCount)
                             End If
 
                             updateAData = DeleteQ(wTableName)
@@ -137,7 +133,7 @@ Public Class clsArchiverAll
                                 ' abort.
                                 updateAData = DeleteQFrag(wTableName)
 
-                                _aaStatus(wTableName & " - DELETING", tract, tract)
+                                _aaStatus(wTableName & " - DELETING", progCount, progCount)
 
                                 If Not executeW(updateAData, True) Then
                                     msgA += wTableName & "'s fragmented data could not be deleted." & vbCrLf
@@ -151,11 +147,11 @@ Public Class clsArchiverAll
                             Return False
                         End If
 
-                    ElseIf wTableName = "General_Info" And synA = selW Then
+                    ElseIf wTableName = "General_Info" And wColumns = aColumns Then
                         ' General_Info is held back until every other table is done, so each
                         ' DeleteQFrag still compares against its rows. Its list still has the
                         ' trailing comma, which is removed here.
-                        inGF = synA.Substring(0, synA.Length - 1)
+                        inGF = wColumns.Substring(0, wColumns.Length - 1)
                         genTF = True
                     ElseIf wTableName = "Databases_Imported" Or wTableName = "TransactionFiles" Or wTableName = "CurrentExtractionPeriod" Then
                         ' Do nothing at all with these 3 tables for the archive utility,since their data should not get deleted at all!
@@ -228,26 +224,26 @@ Public Class clsArchiverAll
     ''' connection in a read-uncommitted transaction, which is committed in Finally.
     ''' </summary>
     Private Function executeA(ByVal comm As String, ByVal isDelete As Boolean) As Boolean
-        Dim commande As New SqlCommand(comm, connAA)
+        Dim cmd As New SqlCommand(comm, connAA)
         Dim connAAU As New SqlConnection(connToArchived.ConnectionString)
 
         Try
-            commande.CommandType = CommandType.Text
+            cmd.CommandType = CommandType.Text
             ' connArcTimeout is text converted to seconds, so it must hold a whole number.
-            commande.CommandTimeout = connArcTimeout
+            cmd.CommandTimeout = connArcTimeout
 
             If uLockA Then
                 If Not isDelete Then
-                    commande.Connection = connAAU
+                    cmd.Connection = connAAU
                     If connAAU.State <> ConnectionState.Open Then connAAU.Open()
                     sqlUncoTrans = connAAU.BeginTransaction(IsolationLevel.ReadUncommitted)
-                    commande.Transaction = sqlUncoTrans
+                    cmd.Transaction = sqlUncoTrans
                 Else
-                    commande.Transaction = sqlAMaintrans
+                    cmd.Transaction = sqlAMaintrans
                 End If
             End If
 
-            Dim ra As Integer = If(isDelete, commande.ExecuteNonQuery(), If(commande.ExecuteScalar() Is Nothing, 0, 1))
+            Dim ra As Integer = If(isDelete, cmd.ExecuteNonQuery(), If(cmd.ExecuteScalar() Is Nothing, 0, 1))
 
             If ra = 0 Or ra = -1 Then
                 Return False
@@ -274,21 +270,21 @@ Public Class clsArchiverAll
     ''' Any command that does not throw counts as success, including one that affects no rows.
     ''' </summary>
     Private Function executeW(ByVal comm As String, ByVal text As Boolean) As Boolean
-        Dim commande As New SqlCommand(comm, connAW)
+        Dim cmd As New SqlCommand(comm, connAW)
         If text Then
-            commande.CommandType = CommandType.Text
+            cmd.CommandType = CommandType.Text
         Else
-            commande.CommandType = CommandType.StoredProcedure
+            cmd.CommandType = CommandType.StoredProcedure
         End If
         ' This conversion is outside the Try, so a non-numeric timeout reaches the caller's Catch.
-        commande.CommandTimeout = connArcTimeout
+        cmd.CommandTimeout = connArcTimeout
 
         If uLockA Then
-            commande.Transaction = sqlWMaintrans
+            cmd.Transaction = sqlWMaintrans
         End If
 
         Try
-            commande.ExecuteNonQuery()
+            cmd.ExecuteNonQuery()
 
             Return True
         Catch ex As Exception
@@ -334,17 +330,17 @@ Public Class clsArchiverAll
     ''' runs. Returns False and logs the reason when either step fails.
     ''' </summary>
     Private Function GenInfo(ByVal qFields As String, ByVal tCount As String) As Boolean
-        Dim ex As Boolean = False
+        Dim exported As Boolean = False
 
         If Not uDelD Then
             _aaStatus("General_Info - EXPORTING", CDbl(tCount) - 0.5, tCount)
             ' Rows archived before for the same period are replaced, as for the other tables.
             executeA(DeleteQ("General_Info"), True)
-            ex = executeW(InsertQ("General_Info", qFields, "General_Info", qFields), True)
+            exported = executeW(InsertQ("General_Info", qFields, "General_Info", qFields), True)
         Else
-            ex = True
+            exported = True
         End If
-        If ex Then
+        If exported Then
             _aaStatus("General_Info - DELETING", tCount, Nothing)
 
             If executeW(DeleteQ("General_Info"), True) Then

@@ -12,7 +12,6 @@ Module modMultiDir
     Public Sub checkErrorDirectories(ByVal allDir As Boolean)
         Try
             Dim Finish As Short
-            Dim di As String = "77"
             Dim dpath As String = ""
             Dim ddesk As String = "\Desktop.ini"
 
@@ -20,8 +19,8 @@ Module modMultiDir
 
             For Each oDir In lstDirs
                 If oDir.Text.ToLower <> "none" And oDir.Text <> "" Then
-                    For sicondex As Short = 1 To Finish
-                        Select Case sicondex
+                    For iPass As Short = 1 To Finish
+                        Select Case iPass
                             Case 1
                                 dpath = oDir.Text & fldrErrors
                             Case 2
@@ -44,7 +43,7 @@ Module modMultiDir
                                     objWriter.WriteLine("IconFile=%SystemRoot%\system32\SHELL32.dll")
                                     ' Pass 3 is the previously-uploaded folder. It gets its own
                                     ' icon and tip for skipped files rather than errors.
-                                    If sicondex = 3 Then
+                                    If iPass = 3 Then
                                         objWriter.WriteLine("IconIndex=147")
                                         objWriter.WriteLine("IconResource=%SystemRoot%\system32\SHELL32.dll,147")
                                         objWriter.WriteLine("InfoTip=Files skipped because of Older/Overwrite setting")
