@@ -47,12 +47,11 @@ Public Class clsExtractor
                                 len = (If((partStream.Length < 4096), partStream.Length, 4096))
                                 buffer = New Byte(CInt(len - 1)) {}
 
-                                Dim assigned As Int32 = 0
-                                Dim total As Int64 = 0
+                                Dim assigned As Int32 = partStream.Read(buffer, 0, buffer.Length)
 
-                                While InlineAssignHelper(assigned, partStream.Read(buffer, 0, buffer.Length)) <> 0
+                                While assigned <> 0
                                     outputStream.Write(buffer, 0, assigned)
-                                    total += len
+                                    assigned = partStream.Read(buffer, 0, buffer.Length)
                                 End While
                             End Using
                         End Using
@@ -107,9 +106,9 @@ Public Class clsExtractor
             ' A ZipFile left open by a failed check or extraction is released before the move.
             If zip IsNot Nothing Then zip.Dispose()
             If ex.Message.ToLower.Contains("root element is missing") Then
-                sendMail("Zip Extraction Error - Package not created by Grabber", ex.Message.ToString & vbCrLf & vbCrLf & "PLEASE TRY TO EXTRACT MANUALLY!", folder)
+                sendMail("Zip Extraction Error - Package not created by Grabber", ex.Message & vbCrLf & vbCrLf & "PLEASE TRY TO EXTRACT MANUALLY!", folder)
             Else
-                sendMail("Zip Extraction Error", ex.Message.ToString & vbCrLf & vbCrLf & "PLEASE TRY TO EXTRACT MANUALLY!", folder)
+                sendMail("Zip Extraction Error", ex.Message & vbCrLf & vbCrLf & "PLEASE TRY TO EXTRACT MANUALLY!", folder)
             End If
 
             _DelMoveList(False, False, nameZip, nameZip)
@@ -136,17 +135,11 @@ Public Class clsExtractor
         Return targetPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-        target = value
-        Return value
-    End Function
-
     Private Sub sendMail(ByVal mSubject As String, ByVal mBody As String, ByVal fPth As String)
         ' Nothing is sent unless fMail is set, and any failure building or sending the message is
         ' swallowed.
         If fMail Then
             Dim Email As Boolean = False
-            Dim cc As String = ""
 
             Dim em As New MailMessage
 
@@ -155,7 +148,6 @@ Public Class clsExtractor
                 em.ReplyToList.Add(New MailAddress("no_replies@education.example", "No Reply"))
 
                 em.Subject = mSubject
-                em.Subject = em.Subject.ToString
 
                 For Each dr As DataRow In dtWatchers.Rows
                     If dr("DC") = "%" Then
@@ -177,7 +169,7 @@ Public Class clsExtractor
                     em.Body &= "PATH:     " & fPth & vbCrLf & vbCrLf & vbCrLf
                 End If
 
-                em.Body &= "MESSAGES: " & Convert.ToChar(10) & Convert.ToChar(10) & mBody
+                em.Body &= "MESSAGES: " & vbLf & vbLf & mBody
 
                 em.Priority = MailPriority.Normal
 

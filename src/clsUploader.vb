@@ -40,7 +40,6 @@ Public Class clsUploader
     Private succU, succA As Boolean
     Private rsTables As ADODB.Recordset
     Private daU As New OleDb.OleDbDataAdapter
-    Private daUSQL As SqlClient.SqlDataAdapter
     Private dsU As New DataSet
     Private uEMIS As String
     Private recordcounter As Integer
@@ -425,30 +424,30 @@ Public Class clsUploader
     ''' Returns 0 on any error, which the caller treats as nothing to archive.
     ''' </summary>
     Private Function importedData() As Integer
-        Dim telCon As New SqlConnection
-        telCon.ConnectionString = SAMSL.ConnToString
+        Dim conSQL As New SqlConnection
+        conSQL.ConnectionString = SAMSL.ConnToString
         Try
             'declare the command
-            Dim temlCmd As New SqlCommand
+            Dim countCmd As New SqlCommand
             Dim iData As Integer = 0
             'open the connection
-            If telCon.State <> ConnectionState.Open Then
-                telCon.Open()
+            If conSQL.State <> ConnectionState.Open Then
+                conSQL.Open()
             End If
             'Begin the transaction
             If fromThread = False Or uLock = True Then
-                theCTrans = telCon.BeginTransaction(IsolationLevel.ReadUncommitted)
-                temlCmd.Transaction = theCTrans
+                theCTrans = conSQL.BeginTransaction(IsolationLevel.ReadUncommitted)
+                countCmd.Transaction = theCTrans
             End If
 
             ' This counts the school's General_Info rows over all periods. It is read after the
             ' commit, so the new import is included; a result above 1 means an earlier period
             ' exists to archive.
-            temlCmd.CommandText = "SELECT COUNT(EmisCode + ImportYear + CAST(ImportMonth AS nvarchar(2))) AS Imports  FROM [General_Info] WHERE [EmisCode] = @EMIS"
-            temlCmd.Parameters.AddWithValue("EMIS", uEMIS)
-            temlCmd.Connection = telCon
+            countCmd.CommandText = "SELECT COUNT(EmisCode + ImportYear + CAST(ImportMonth AS nvarchar(2))) AS Imports  FROM [General_Info] WHERE [EmisCode] = @EMIS"
+            countCmd.Parameters.AddWithValue("EMIS", uEMIS)
+            countCmd.Connection = conSQL
             'get the number of imports
-            iData = CType(temlCmd.ExecuteScalar, Integer)
+            iData = CType(countCmd.ExecuteScalar, Integer)
             'Commit the transaction
             If fromThread = False Or uLock = True Then
                 If theCTrans IsNot Nothing Then
@@ -458,7 +457,7 @@ Public Class clsUploader
             'return the number of imports
             Return iData
         Catch ex As Exception
-            msg = msg & "Error while checking archiveable data: " & ex.Message.ToString & vbCrLf
+            msg = msg & "Error while checking archiveable data: " & ex.Message & vbCrLf
             Return 0
         Finally
             If fromThread = False Or uLock = True Then
@@ -466,8 +465,8 @@ Public Class clsUploader
                     theCTrans.Dispose()
                 End If
             End If
-            If telCon.State <> ConnectionState.Closed Then
-                telCon.Close()
+            If conSQL.State <> ConnectionState.Closed Then
+                conSQL.Close()
             End If
         End Try
     End Function
@@ -531,25 +530,25 @@ Public Class clsUploader
                             ' the folder.
                             overNewer = checkNewer_MarksAtt(vEMIS)
                             If overNewer Then
-                                ' 6 and 7 are the MsgBox Yes and No results. Thread runs set them
-                                ' directly so that both paths share the code below.
-                                askI = 6
+                                ' Thread runs set the MsgBox result directly so that both paths
+                                ' share the code below.
+                                askI = MsgBoxResult.Yes
                             Else
-                                askI = 7
+                                askI = MsgBoxResult.No
                             End If
                         Else
-                            askI = 6
+                            askI = MsgBoxResult.Yes
                         End If
                     Else
-                        askI = 7
+                        askI = MsgBoxResult.No
                     End If
                 Else
                     askI = MsgBox("The school info was imported/updated on " & imdate.Substring(0, 10) & vbCrLf & "Do you want to continue with the export?", MsgBoxStyle.YesNo, "Imported School")
                 End If
                 ' An invalid EMIS turns any answer into No.
-                If CheckEmis(vEMIS) = False Then askI = 7
+                If CheckEmis(vEMIS) = False Then askI = MsgBoxResult.No
                 'if the school is going to be imported
-                If askI = 6 Then
+                If askI = MsgBoxResult.Yes Then
                     'define the cmmand
                     Dim cmdE As New SqlCommand
                     'begin the transaction
@@ -597,14 +596,14 @@ Public Class clsUploader
                 Else
                     MsgBox("This is the first time import of this school's data for the selected month", MsgBoxStyle.Information)
                 End If
-                ' A True doNotImport lets the import go ahead; it stays True when uFS is off.
-                Dim doNotImport As Boolean = True
+                ' canImport stays True when uFS is off.
+                Dim canImport As Boolean = True
                 If uFS = True Then
                     ' newMonth True makes the check compare attendance week counts instead of
                     ' marks.
-                    doNotImport = checkNewer_MarksAtt(vEMIS, True)
+                    canImport = checkNewer_MarksAtt(vEMIS, True)
                 End If
-                If doNotImport Then
+                If canImport Then
                     If CheckEmis(vEMIS) Then
                         If WriteGeneralSchoolInfo(vEMIS, dSet) Then
                             WriteLURITStable(vEMIS)
@@ -624,7 +623,7 @@ Public Class clsUploader
             End If
         Catch ex As Exception
             chkIfImported = False
-            msg = msg & "Error checking Previous Imports: " & ex.Message.ToString & vbCrLf
+            msg = msg & "Error checking Previous Imports: " & ex.Message & vbCrLf
         Finally
             If fromThread = False Or uLock = True Then
                 If theCTrans IsNot Nothing Then
@@ -654,16 +653,16 @@ Public Class clsUploader
                 connAccOLE.Open()
             End If
 
-            Dim salsamsC As New OleDb.OleDbCommand
+            Dim accCmd As New OleDb.OleDbCommand
             ' OLE DB binds parameters by position, so this single DY value serves each query below
             ' that has one placeholder. The parameters are cleared before the MAX query because it
             ' has none.
-            salsamsC.Parameters.AddWithValue("DY", Tyear)
-            salsamsC.Connection = connAccOLE
+            accCmd.Parameters.AddWithValue("DY", Tyear)
+            accCmd.Connection = connAccOLE
             If Tmonth = 12 Then
                 Dim PRc As Integer = 0
-                salsamsC.CommandText = "SELECT Count(Promotions.YearPromoted) AS YP FROM Promotions WHERE (Promotions.YearPromoted = @DY)"
-                PRc = CType(salsamsC.ExecuteScalar, Integer)
+                accCmd.CommandText = "SELECT Count(Promotions.YearPromoted) AS YP FROM Promotions WHERE (Promotions.YearPromoted = @DY)"
+                PRc = CType(accCmd.ExecuteScalar, Integer)
                 If PRc > 0 Then
                     UpDb = True
                 Else
@@ -681,8 +680,8 @@ Public Class clsUploader
                         dr = dtLatestAttendanceCount.Rows.Find(viewPkEMIS)
                         If dr IsNot Nothing Then
                             Dim attCheck As Integer = 0
-                            salsamsC.CommandText = "SELECT COUNT(ASt.WeekId) AS NumberWeeks FROM AbsenteeStatistics AS ASt WHERE (YEAR(ASt.WeekId) = @DY)"
-                            attCheck = CType(salsamsC.ExecuteScalar, Integer)
+                            accCmd.CommandText = "SELECT COUNT(ASt.WeekId) AS NumberWeeks FROM AbsenteeStatistics AS ASt WHERE (YEAR(ASt.WeekId) = @DY)"
+                            attCheck = CType(accCmd.ExecuteScalar, Integer)
                             If attCheck > dr.Item("NumberWeeks") Then
                                 Return True
                             ElseIf attCheck < dr.Item("NumberWeeks") Then
@@ -717,8 +716,8 @@ Public Class clsUploader
                         dr = dtLatestMarkCount.Rows.Find(viewPkEMIS)
                         If dr IsNot Nothing Then
                             Dim marksCheck As Integer = 0
-                            salsamsC.CommandText = "SELECT Count(ReportMarks.Datayear) AS MarksCount FROM ReportMarks HAVING (((ReportMarks.Datayear)=@DY))"
-                            marksCheck = CType(salsamsC.ExecuteScalar, Integer)
+                            accCmd.CommandText = "SELECT Count(ReportMarks.Datayear) AS MarksCount FROM ReportMarks HAVING (((ReportMarks.Datayear)=@DY))"
+                            marksCheck = CType(accCmd.ExecuteScalar, Integer)
                             If marksCheck > dr.Item("MarksCount") Then
                                 msg = msg & "This Months previously imported Report Marks were less (" & dr.Item("MarksCount") & " vs " & marksCheck & ")" & vbCrLf
                                 If marksCheck - dr.Item("MarksCount") < 200 Then
@@ -747,11 +746,11 @@ Public Class clsUploader
                             If connAccOLE.State <> ConnectionState.Open Then
                                 connAccOLE.Open()
                             End If
-                            salsamsC.Parameters.Clear()
-                            salsamsC.CommandText = "SELECT Max(AbsenteeStatistics.WeekId) AS LatestWeek FROM AbsenteeStatistics"
+                            accCmd.Parameters.Clear()
+                            accCmd.CommandText = "SELECT Max(AbsenteeStatistics.WeekId) AS LatestWeek FROM AbsenteeStatistics"
                             ' An empty AbsenteeStatistics gives DBNull here, CDate throws, and the
                             ' Catch returns False.
-                            Dim attCheck As Date = CDate(salsamsC.ExecuteScalar)
+                            Dim attCheck As Date = CDate(accCmd.ExecuteScalar)
                             If attCheck > dr.Item("LatestWeek") Then
                                 msg = msg & "This Months previously imported Attendance was older (" & dr.Item("LatestWeek") & " vs " & attCheck & ")" & vbCrLf
                                 Return True
@@ -776,7 +775,7 @@ Public Class clsUploader
             End If
 
         Catch ex As Exception
-            msg = msg & "Error checking Access Marks and Attendance: " & ex.Message.ToString & vbCrLf
+            msg = msg & "Error checking Access Marks and Attendance: " & ex.Message & vbCrLf
             Return False
         Finally
             ' connAccOLE is closed on every exit, including the early returns.
@@ -813,22 +812,22 @@ Public Class clsUploader
                     Else
                         oldE = False
                     End If
-                    Dim asc As Integer
+                    Dim answer As Integer
                     If fromThread = True And oldE = True Then
                         If uOlder = True Then
-                            asc = 6
+                            answer = MsgBoxResult.Yes
                         Else
-                            asc = 7
+                            answer = MsgBoxResult.No
                         End If
                         msg = msg & "There is a newer import for this school on " & nyear.ToString & "/" & nmonth.ToString & ". Older Import: " & uOlder.ToString & vbCrLf
                     Else
                         If oldE = True Then
-                            asc = MsgBox("There is a newer import for this school on " & nyear.ToString & "/" & nmonth.ToString & ". Do you want to continue with the export?", MsgBoxStyle.YesNo, "Imported School")
+                            answer = MsgBox("There is a newer import for this school on " & nyear.ToString & "/" & nmonth.ToString & ". Do you want to continue with the export?", MsgBoxStyle.YesNo, "Imported School")
                         Else
                             Return False
                         End If
                     End If
-                    If asc = 6 Then
+                    If answer = MsgBoxResult.Yes Then
                         Return False
                     Else
                         Return True
@@ -896,12 +895,12 @@ Public Class clsUploader
             Dim dCmd As New OleDb.OleDbCommand
             Dim r As Integer
             Dim x As DataRow
-            Dim insertS, queryT, header, values, e As String
+            Dim insertS, queryT, header, values As String
             _DelTableNames.Invoke(vtable, tVar)
 
             'get the column names
             queryT = "select * from " & vtable
-            If connAccADO.State <> ConnectionState.Open Then
+            If connAccADO.State <> ADODB.ObjectStateEnum.adStateOpen Then
                 connAccADO.Open()
             End If
             rQuery.Open(queryT, connAccADO)
@@ -955,7 +954,6 @@ Public Class clsUploader
             _DelProgressBar.Invoke(tVar, 0)
             For Each x In dSet.Tables(vtable).Rows
 
-                e = ""
                 For r = 0 To rQuery.Fields.Count - 1
                     If rQuery.Fields(r).Name <> "PastelCode" Then
                         ' x(r) relies on column r of the filled DataTable matching field r of the
@@ -977,7 +975,6 @@ Public Class clsUploader
             Next
 
             'show that general school info was imported successfully
-            Dim vTableName As String = vtable
             ' Removing the table lets a later Fill with the same name start empty instead of
             ' appending.
             dSet.Tables.Remove(vtable)
@@ -1225,7 +1222,6 @@ Public Class clsUploader
                     theCommand.CommandTimeout = connTimeout
                     Dim coll As String 'colums list
                     Dim value As String 'values list to be inserted
-                    Dim paraN As String 'columns as parameters
                     Dim insertS As String 'insert statement
                     Dim querySelectT As String
                     Dim r As Integer 'counter
@@ -1234,7 +1230,6 @@ Public Class clsUploader
 
                     coll = ""
                     value = ""
-                    paraN = ""
                     _DelTableNames.Invoke(table_name, tVar)
 
                     _DelStatus.Invoke(tVar, "Writing " & table_name)
@@ -1281,7 +1276,6 @@ Public Class clsUploader
                     _DelProgressBar.Invoke(tVar, 0)
                     For Each x In dSet.Tables(table_name).Rows
                         If stopIT = False Then
-                            paraN = ""
                             For r = 0 To rTable.Fields.Count - 1
                                 If rTable.Fields(r).Name <> "PastelCode" And rTable.Fields(r).Name <> "IPicture" Then
                                     theCommand.Parameters.AddWithValue(rTable.Fields(r).Name, x(r))
@@ -1311,7 +1305,6 @@ Public Class clsUploader
                         End If
                     Next
 quitIt:
-                    Dim vTableName As String = table_name
                     dSet.Tables.Remove(table_name)
                     _DelTableNames.Invoke("", tVar)
                 End If
@@ -1335,7 +1328,7 @@ quitIt:
             bCommit = False
             Dim fromAbort As String = vbCrLf & vbCrLf & "There was an ERROR importing " & table_name & ". " & vbCrLf & "Errormessage: "
             fromAbort = fromAbort & vbCrLf & ex.Message
-            fromAbort = fromAbort & buildErrorResponse(ex.Message.ToString)
+            fromAbort = fromAbort & buildErrorResponse(ex.Message)
 
             If fromThread Then
                 msg = msg & fromAbort & vbCrLf
@@ -1504,7 +1497,6 @@ quitIt:
                 End If
 
 
-                Dim vTableName As String = table_name
                 dSet.Tables.Remove(table_name)
                 _DelTableNames.Invoke("", tVar)
 
@@ -1527,7 +1519,7 @@ quitIt:
             bCommit = False
             Dim fromAbort As String = vbCrLf & vbCrLf & "There was an ERROR importing " & table_name & ". " & vbCrLf & "Errormessage: "
             fromAbort = fromAbort & vbCrLf & ex.Message
-            fromAbort = fromAbort & buildErrorResponse(ex.Message.ToString)
+            fromAbort = fromAbort & buildErrorResponse(ex.Message)
 
             If fromThread Then
                 msg = msg & fromAbort & vbCrLf
@@ -1545,34 +1537,34 @@ quitIt:
     ''' </summary>
     Private Function buildSelect(ByVal tbName As String) As String
 
-        ' pmonth holds a year: Tyear, or Tyear - 1 when Tmonth is 1. For Tyear 2024 and Tmonth 1
+        ' dataYear is Tyear, or Tyear - 1 when Tmonth is 1. For Tyear 2024 and Tmonth 1
         ' it is "2023", so Absentees start at 2022/01/01 and LearnerCass reads DataYear 2023. In
         ' February it is "2024", and Absentees start at 2023/01/01.
-        Dim pmonth As String = Tyear
+        Dim dataYear As String = Tyear
         If Tmonth = 1 Then
-            pmonth = (CType(Tyear, Integer) - 1).ToString
+            dataYear = (CType(Tyear, Integer) - 1).ToString
         End If
 
         Select Case tbName
             Case "Absentees"
                 ' GROUP BY collapses duplicate absence rows, keeping the highest Id of each group.
-                Return String.Format("SELECT DISTINCT MAX(Id) AS Id, Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear, MAX(ReasonID) as ReasonID, Max(ReasonOther) as ReasonOther FROM {0} GROUP BY Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear HAVING (DateAbsent >= #{1}/01/01#)", tbName, CType(pmonth, Double) - 1)
+                Return String.Format("SELECT DISTINCT MAX(Id) AS Id, Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear, MAX(ReasonID) as ReasonID, Max(ReasonOther) as ReasonOther FROM {0} GROUP BY Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear HAVING (DateAbsent >= #{1}/01/01#)", tbName, CType(dataYear, Double) - 1)
             Case "Absentees_nopatch"
-                Return String.Format("SELECT DISTINCT MAX(Id) AS Id, Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear FROM Absentees GROUP BY Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear HAVING (DateAbsent >= #{0}/01/01#)", CType(pmonth, Double) - 1)
+                Return String.Format("SELECT DISTINCT MAX(Id) AS Id, Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear FROM Absentees GROUP BY Learnerid, DateAbsent, Grade, Class, WeekId, Gender, DataYear HAVING (DateAbsent >= #{0}/01/01#)", CType(dataYear, Double) - 1)
 
             Case "AbsenteeStatistics"
                 ' AbsenteeStatistics always start at 1 January of Tyear - 1, whatever the month.
                 Return String.Format("SELECT DISTINCT MAX(Id) AS Id, WeekId, Grade, Class, Gender, TotalAbsent, TotalAttended, PossAttended, Days, AveAttended, Enrolment, Datayear FROM {0} GROUP BY WeekId, Grade, Class, Gender, TotalAbsent, TotalAttended, PossAttended, Days, AveAttended, Enrolment, Datayear HAVING (WeekId >= #{1}/01/01#)", tbName, (CType(Tyear, Integer) - 1).ToString)
             Case "LearnerCass"
-                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, pmonth)
+                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, dataYear)
             Case "LearnerCassActivities"
-                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, pmonth)
+                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, dataYear)
             Case "ReportMarks" 'get year earlier for marks
                 Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}') OR (DataYear = '{2}')", tbName, Tyear, CType(Tyear, Integer) - 1)
             Case "SubjectCriteria"
-                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, pmonth)
+                Return String.Format("SELECT * from {0}  WHERE (DataYear = '{1}')", tbName, dataYear)
             Case "SubjectCriteriaActivities"
-                Return String.Format("SELECT * from {0}  WHERE (ActivityDate >= #{1}/01/01#)", tbName, pmonth)
+                Return String.Format("SELECT * from {0}  WHERE (ActivityDate >= #{1}/01/01#)", tbName, dataYear)
             Case "StaffAbsentees"
                 ' Staff absences reach back two years before Tyear.
                 Return String.Format("SELECT DISTINCT MAX(Id) AS Id, Staffid, DateAbsent, WeekId, Gender, Category FROM {0} GROUP BY Staffid, DateAbsent, WeekId, Gender, Category HAVING (DateAbsent >= #{1}/01/01#)", tbName, (CType(Tyear, Integer) - 2).ToString)
@@ -1592,33 +1584,31 @@ quitIt:
 
     End Function
     Private Function buildErrorResponse(ByVal eMsg As String) As String
-        Dim esf As Boolean = True
-        ' esf is True and "=" here compares, so a branch fires when its test is True. The first
-        ' match wins, so the snapshot-isolation test must stay ahead of the general ones. The "NO
-        ' NEED TO CONTACT" replies are the text UploadIt looks for to leave the school out of the
-        ' failure mail.
-        If esf = eMsg.ToLower.Contains("snapshot isolation") Then
+        ' The first match wins, so the snapshot-isolation test must stay ahead of the general ones.
+        ' The "NO NEED TO CONTACT" replies are the text UploadIt looks for to leave the school out
+        ' of the failure mail.
+        If eMsg.ToLower.Contains("snapshot isolation") Then
             'works for "An error occurred while starting the transaction. The source of the transaction was not specified. Specify the transaction source argument and try again. Snapshot isolation transactions must specify a source for the transaction."
             Return ("NO NEED TO CONTACT THE SCHOOL AT THIS STAGE!" & vbCrLf & vbCrLf & "Head Office will copy the database back & retry this upload." & vbCrLf & vbCrLf)
-        ElseIf esf = eMsg.Contains("STREAM") Then
+        ElseIf eMsg.Contains("STREAM") Then
             Return ("Please check the values of table and column specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!")
-        ElseIf esf = eMsg.Contains("DBNull.Value") Then
+        ElseIf eMsg.Contains("DBNull.Value") Then
             Return ("Please check the table and column specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!THIS CAN BE CORRECTED BY A PREVIOUSLY SUPPLIED EMQ FILE. " & vbCrLf & "IF NO EMQ WAS PREVIOUSLY SUPPLIED, PLEASE REQUEST ONE.")
-        ElseIf esf = eMsg.Contains("Violation of PRIMARY KEY") Then
+        ElseIf eMsg.Contains("Violation of PRIMARY KEY") Then
             Return ("Please check the table and column specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!THIS CAN BE CORRECTED BY A PREVIOUSLY SUPPLIED EMQ FILE. " & vbCrLf & "IF NO EMQ WAS PREVIOUSLY SUPPLIED, PLEASE REQUEST ONE.")
-        ElseIf esf = eMsg.Contains("overflow") Then
+        ElseIf eMsg.Contains("overflow") Then
             Return ("Please check the data for the table specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!")
-        ElseIf esf = eMsg.Contains("cannot be converted to type datetime") Then
+        ElseIf eMsg.Contains("cannot be converted to type datetime") Then
             Return ("Please check the date values for the table specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!")
-        ElseIf esf = eMsg.ToLower.Contains("voilation") Then
+        ElseIf eMsg.ToLower.Contains("voilation") Then
             Return ("Please check and remove duplicate data for the table specified in the database. " & vbCrLf & vbCrLf & "THIS HAS TO BE CORRECTED BY THE TRAINER AT SCHOOL LEVEL & A RESUBMISSION OR REQUEST TO RE-UPLOAD IS REQUIRED!")
-        ElseIf esf = eMsg.ToLower.Contains("deadlocked") Then
+        ElseIf eMsg.ToLower.Contains("deadlocked") Then
             Return ("NO NEED TO CONTACT THE SCHOOL AT THIS STAGE!" & vbCrLf & vbCrLf & "Head Office will copy the database back & retry this upload." & vbCrLf & vbCrLf)
-        ElseIf esf = eMsg.ToLower.Contains("timeout expired") Then
+        ElseIf eMsg.ToLower.Contains("timeout expired") Then
             Return ("NO NEED TO CONTACT THE SCHOOL AT THIS STAGE!" & vbCrLf & vbCrLf & "Head Office will copy the database back & retry this upload." & vbCrLf & vbCrLf)
-        ElseIf esf = eMsg.ToLower.Contains("string from the data source cannot be converted to type nvarchar") Then
+        ElseIf eMsg.ToLower.Contains("string from the data source cannot be converted to type nvarchar") Then
             Return ("NO NEED TO CONTACT THE SCHOOL AT THIS STAGE!" & vbCrLf & vbCrLf & "Head Office will check and notify if the data is invalid, otherwise the warehouse will be adapted & the upload retried." & vbCrLf & vbCrLf)
-        ElseIf esf = (eMsg.ToLower.Contains("cannot insert the value null into column 'loanid'") Or eMsg.ToLower.Contains("cannot insert the value null into column 'quantityid'")) Then
+        ElseIf eMsg.ToLower.Contains("cannot insert the value null into column 'loanid'") Or eMsg.ToLower.Contains("cannot insert the value null into column 'quantityid'") Then
             Return (vbCrLf & "PLEASE INSTALL CALDEMEX Patch v15.3.0 OR LATER!" & vbCrLf & vbCrLf & "Kindly Re-Submit after Patching, Old Unpatched Data can not be imported." & vbCrLf & vbCrLf)
         Else
             Return ("Please try to reimport this database. If the problem occurs again, call the administrator")
@@ -1757,20 +1747,20 @@ quitIt:
         ' Nothing is sent unless uFMail or sChl is set.
         If uFMail = True Or sChl = True Then
             Dim rBool As Boolean = False
-            Dim zPath As String = ""
+            Dim districtDC As String = ""
             Dim zMail As New MailMessage
             Try
                 zMail.From = New MailAddress("auto@warehouse-mail.example", "EMIS Warehouse")
                 zMail.ReplyToList.Add(New MailAddress("no_replies@warehouse-mail.example", "No Reply"))
                 zMail.Subject = mSubject
-                zMail.Subject = zMail.Subject.ToString & " (" & uEMIS & ")"
+                zMail.Subject = zMail.Subject & " (" & uEMIS & ")"
                 If sChl = False Then
                     ' The district is the first dtWatchers row whose DC contains "dc" and also
                     ' appears in fPth.
                     For Each dr As DataRow In dtWatchers.Rows
                         If dr.Item("DC").ToString.ToLower.Contains("dc") Then
                             If fPth.ToLower.Contains(dr.Item("DC").ToString.ToLower) Then
-                                zPath = dr.Item("DC")
+                                districtDC = dr.Item("DC")
                                 Exit For
                             End If
                         End If
@@ -1780,14 +1770,14 @@ quitIt:
                         ' Rows with DC "%" receive every mail: as CC when a district matched, and
                         ' as To otherwise.
                         If dr.Item("DC") = "%" Then
-                            If zPath <> "" Then
+                            If districtDC <> "" Then
                                 zMail.CC.Add(New MailAddress(dr.Item("EMail"), dr.Item("Watcher")))
                             Else
                                 zMail.To.Add(New MailAddress(dr.Item("EMail"), dr.Item("Watcher")))
                                 rBool = True
                             End If
-                        ElseIf zPath <> "" Then
-                            If dr.Item("DC") = zPath Then
+                        ElseIf districtDC <> "" Then
+                            If dr.Item("DC") = districtDC Then
                                 zMail.To.Add(New MailAddress(dr.Item("EMail"), dr.Item("Watcher")))
                                 rBool = True
                             End If
@@ -1842,7 +1832,7 @@ quitIt:
                 End If
 
 
-                zMail.Body = zMail.Body & "MESSAGES: " & Convert.ToChar(10) & Convert.ToChar(10) & mBody
+                zMail.Body = zMail.Body & "MESSAGES: " & vbLf & vbLf & mBody
                 zMail.Priority = MailPriority.Normal
                 Dim SmtpServer As New SmtpClient(My.Settings.stSMTP)
                 SmtpServer.UseDefaultCredentials = False

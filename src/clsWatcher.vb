@@ -16,7 +16,7 @@ Public Class clsWatcher
     Private iSec As Integer
     Private CRed As Boolean
     Sub ReComp()
-        Dim DontWriteError As Boolean = False
+        Dim sendErrorMail As Boolean = False
         ' Keeps the trailing backslash, for example "C:\in\a.mdb" gives "C:\in\". Without a
         ' backslash fP is "", and the log and error paths become relative.
         Dim fP As String = fullDB.Substring(0, fullDB.LastIndexOf("\") + 1)
@@ -65,7 +65,7 @@ Public Class clsWatcher
                                 CompactRenameDB()
                                 ' An error mail goes out whenever CompactRenameDB did not set
                                 ' CRed.
-                                DontWriteError = Not CRed
+                                sendErrorMail = Not CRed
                             Else
                                 msg &= Date.Now.ToString & "    -  Previously renamed, skipped Compact & Repair"
                                 _DelMoveList(False, True, nameDB, nn)
@@ -79,7 +79,7 @@ Public Class clsWatcher
                         _DelMoveList(False, True, nameDB, nn)
                     End If
                 Else 'Schoolinfo
-                    DontWriteError = True
+                    sendErrorMail = True
                     msg &= "    -  Please first correct the EMIS, skipped Address Fix & Compact/Repair"
                     MoveITinClass(fullDB, fP & fldrErrors & "\" & nameDB)
                     _DelMoveList(False, False, nameDB, nameDB)
@@ -90,12 +90,12 @@ Public Class clsWatcher
             End If
 
         ElseIf s = "noEmis" Then 'no EMIS
-            DontWriteError = True
+            sendErrorMail = True
             _DelMoveList(False, False, nameDB, nameDB)
             MoveITinClass(fullDB, fP & fldrErrors & "\" & nameDB)
             msg &= Date.Now.ToString & "    -  Unable to get EMIS Number." & vbCrLf & vbCrLf
         Else 'Some Error in sourcing EMIS.
-            DontWriteError = True
+            sendErrorMail = True
             _DelMoveList(False, False, nameDB, nameDB)
             MoveITinClass(fullDB, fP & fldrErrors & "\" & nameDB)
             msg &= Date.Now.ToString & "    -  GetDBEMIS: " & s & vbCrLf & vbCrLf
@@ -103,7 +103,7 @@ Public Class clsWatcher
         WriteThread(msg, logName, fP)
         ' The mail is sent only for failures: no EMIS, a lookup error, an uncorrected EMIS, or an
         ' unfinished compact or rename.
-        If DontWriteError Then sendMail("COMPACT RENAME ERROR", msg, fP & fldrErrors & "\")
+        If sendErrorMail Then sendMail("COMPACT RENAME ERROR", msg, fP & fldrErrors & "\")
     End Sub
     Private Shared Function RemoveAttribute(ByVal attributes As FileAttributes, ByVal attributesToRemove As FileAttributes) As FileAttributes
         Return CType(attributes And (Not attributesToRemove), FileAttributes)
@@ -169,11 +169,11 @@ Public Class clsWatcher
         Dim oDa As New System.Data.OleDb.OleDbDataAdapter(oCmd)
         Try
             If oldb.State <> ConnectionState.Open Then oldb.Open()
-            Dim dt As New DataSet
-            oDa.Fill(dt, "L")
+            Dim dsAddr As New DataSet
+            oDa.Fill(dsAddr, "L")
             oCmd.CommandText = "SELECT ParentID, StreetAddress1, StreetAddress2, StreetAddress3, PostalAddress1, PostalAddress2,PostalAddress3 FROM Parent_Info WHERE (((InStr([StreetAddress1],Chr(13)))>0)) OR (((InStr([StreetAddress2],Chr(13)))>0)) OR (((InStr([StreetAddress3],Chr(13)))>0)) OR (((InStr([StreetAddress1],Chr(10)))>0) OR ((InStr([PostalAddress1],Chr(10)))>0)) OR (((InStr([StreetAddress2],Chr(10)))>0) OR ((InStr([PostalAddress2],Chr(10)))>0)) OR (((InStr([StreetAddress3],Chr(10)))>0) OR ((InStr([PostalAddress3],Chr(10)))>0)) OR (((InStr([PostalAddress1],Chr(13)))>0)) OR (((InStr([PostalAddress2],Chr(13)))>0)) OR (((InStr([PostalAddress3],Chr(13)))>0));"
-            oDa.Fill(dt, "P")
-            For Each r As DataRow In dt.Tables("L").Rows
+            oDa.Fill(dsAddr, "P")
+            For Each r As DataRow In dsAddr.Tables("L").Rows
                 oCmd.CommandText = "UPDATE Learner_Info SET Address1 = ?, Address2 = ?, Address3 = ? WHERE ID = ?"
                 oCmd.Parameters.Clear()
                 ' Only CR LF pairs are removed. A lone CR or LF stays in the address.
@@ -183,7 +183,7 @@ Public Class clsWatcher
                 oCmd.Parameters.AddWithValue("@ID", r("ID"))
                 oCmd.ExecuteNonQuery()
             Next
-            For Each r As DataRow In dt.Tables("P").Rows
+            For Each r As DataRow In dsAddr.Tables("P").Rows
                 oCmd.CommandText = "UPDATE Parent_Info SET StreetAddress1 = ?, StreetAddress2 = ?, StreetAddress3 = ?, PostalAddress1 = ?, PostalAddress2 = ?, PostalAddress3 = ? WHERE ParentID = ?"
                 oCmd.Parameters.Clear()
                 oCmd.Parameters.AddWithValue("@StreetAddress1", r("StreetAddress1").ToString.Replace(vbCrLf, ""))
@@ -394,7 +394,6 @@ Public Class clsWatcher
                 msg.From = New System.Net.Mail.MailAddress("warehouse@schools.example", "EMIS Warehouse")
                 msg.ReplyToList.Add(New System.Net.Mail.MailAddress("no_replies@schools.example", "No Reply"))
                 msg.Subject = mSubject
-                msg.Subject = msg.Subject.ToString
                 ' wn becomes the first watcher DC value containing "dc" that also appears in the
                 ' file's path.
                 For Each dr As DataRow In dtWatchers.Rows
@@ -432,8 +431,8 @@ Public Class clsWatcher
                 ' so the mail still goes out.
                 Try
                     If dtWatchersCircuit.Rows.Count > 0 Then
-                        Dim da() = {dbEMIS}
-                        Dim dr As DataRow = dtWatchersCircuit.Rows.Find(da)
+                        Dim key() = {dbEMIS}
+                        Dim dr As DataRow = dtWatchersCircuit.Rows.Find(key)
                         If dr IsNot Nothing Then
                             msg.CC.Add(New System.Net.Mail.MailAddress(dr("EMail")))
                         End If
@@ -450,7 +449,7 @@ Public Class clsWatcher
                 msg.Body &= "MONTH:    " & Tmonth.ToString & vbCrLf & vbCrLf
                 msg.Body &= "FILE:     " & nameDB & vbCrLf & vbCrLf
                 If fPth <> "" Then msg.Body &= "PATH:     " & fPth & vbCrLf & vbCrLf & vbCrLf
-                msg.Body &= "MESSAGES: " & Convert.ToChar(10) & Convert.ToChar(10) & mBody
+                msg.Body &= "MESSAGES: " & vbLf & vbLf & mBody
                 msg.Priority = System.Net.Mail.MailPriority.Normal
 
                 Dim smtp As Object = New System.Net.Mail.SmtpClient(My.Settings.stSMTP)

@@ -97,9 +97,9 @@ Module modLURITS
     Public Function CheckValidDate() As Boolean
         Dim ThisMonth As Short = Date.Now.Month
         Dim ThisYear As Short = DateTime.Now.Year
-        Dim [cDate] As Integer = (ThisYear * 100) + ThisMonth
+        Dim currentDate As Integer = (ThisYear * 100) + ThisMonth
         Dim impDate As Integer = (CDbl(Tyear) * 100) + Tmonth
-        If impDate <= [cDate] Then
+        If impDate <= currentDate Then
             Return True
         Else
             If MessageBox.Show("WARNING: The Import Month/Year is in the future.", "Are you sure you want to import for a date in the future?", _

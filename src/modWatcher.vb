@@ -388,7 +388,7 @@ Module modWatcher
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Error Getting " & db & " Table Names", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Error Getting " & db & " Table Names", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         Finally
             If theTrans IsNot Nothing Then theTrans.Dispose()
@@ -436,7 +436,7 @@ Module modWatcher
             End If
             Return True
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Error Getting " & db & " Field Names", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Error Getting " & db & " Field Names", MessageBoxButtons.OK, MessageBoxIcon.Error)
             If db = "Warehouse" Then dsWTF.Tables.Clear() Else dsATF.Tables.Clear()
             Return False
         End Try
@@ -482,7 +482,7 @@ Module modWatcher
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Watcher Report Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Watcher Report Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             cmd.Parameters.Clear()
             adapter.Dispose()
@@ -529,7 +529,7 @@ Module modWatcher
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Import Report Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message, "Import Report Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             cmd.Parameters.Clear()
             adapter.Dispose()
