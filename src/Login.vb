@@ -156,8 +156,8 @@ Public Class Login
     ''' </summary>
     Private Sub CreateArch()
 
-        Dim s3 As String = ""
-        Dim s2 As String = ""
+        Dim warehouseCollation As String = ""
+        Dim archiveCollation As String = ""
 
         Dim sc As New SqlConnection("Server=" & SAMSL.Serverip)
 
@@ -170,15 +170,15 @@ Public Class Login
             Dim sCom As SqlCommand = sc.CreateCommand
             sCom.CommandText = sp_CreateArch(txtArchiveDatabase.Text)
             If sc.State <> ConnectionState.Open Then sc.Open()
-            Dim st As Int16 = sCom.ExecuteNonQuery()
+            sCom.ExecuteNonQuery()
             ' getCollation closes each connection in its Finally block. A failed read returns an
             ' error text, so a failure also shows up here as a mismatch.
-            s3 = getCollation(connTo)
-            s2 = getCollation(connToArchived)
-            If s3 <> s2 Then
+            warehouseCollation = getCollation(connTo)
+            archiveCollation = getCollation(connToArchived)
+            If warehouseCollation <> archiveCollation Then
                 MessageBox.Show("The Archive Database has been Created." & vbNewLine & vbNewLine & _
                                 "The Collation settings of the Server and the Warehouse Database do not Match!" & vbNewLine & vbNewLine & _
-                                "To ensure Successful Archiving you have to manually change the ARCHIVE database Collation from '" & s2 & "' to '" & s3 & "' in SQL Server before creating any tables.", _
+                                "To ensure Successful Archiving you have to manually change the ARCHIVE database Collation from '" & archiveCollation & "' to '" & warehouseCollation & "' in SQL Server before creating any tables.", _
                                 "Database Created - Collation Mismatch", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 ' On a collation mismatch the method exits before ucArchTables is set and before
                 ' the login is retried.
@@ -312,25 +312,25 @@ Public Class Login
 
         Try
             If dBase = txtDatabaseName.Text Then
-                Dim vv As String = ""
+                Dim dbVersion As String = ""
                 Dim sc As New SqlCommand
                 theTrans = dConn.BeginTransaction(IsolationLevel.ReadUncommitted)
                 sc.CommandText = "SELECT TOP 1 [Version] from [WarehouseUploadVersion]"
                 sc.Connection = dConn
                 sc.Transaction = theTrans
-                vv = sc.ExecuteScalar()
+                dbVersion = sc.ExecuteScalar()
                 theTrans.Commit()
                 ' lVersion.Text is "Major.Minor" from Login_Load, for example "3.7". The stored
                 ' version must match that text exactly.
-                If vv = lVersion.Text Then
+                If dbVersion = lVersion.Text Then
                     Return "True"
                 ElseIf SAMSL.tvS Then
 
-                    MsgBox("The selected database uses another version (v" & vv & ") of this upload tool. " & vbNewLine & _
+                    MsgBox("The selected database uses another version (v" & dbVersion & ") of this upload tool. " & vbNewLine & _
                            "Skipping version check.", MsgBoxStyle.Information, "CaltaTra")
                     Return "True"
                 Else
-                    MsgBox("The selected database uses another version (v" & vv & ") of this upload tool. " & vbNewLine & _
+                    MsgBox("The selected database uses another version (v" & dbVersion & ") of this upload tool. " & vbNewLine & _
                            "Please update your upload tool or update the WarehouseUploadVersion table in the warehouse", MsgBoxStyle.Information, "CaltaTra")
                     Return "False"
                 End If
@@ -344,7 +344,7 @@ Public Class Login
                 MsgBox("Unable to check the upload version. " & vbNewLine & "Please ensure the the database tables exist.", MsgBoxStyle.Information, "CaltaTra")
                 Return "NoTables"
             Else
-                MsgBox(ex.Message.ToString, MsgBoxStyle.Information, "Version Check Error")
+                MsgBox(ex.Message, MsgBoxStyle.Information, "Version Check Error")
                 Return "False"
             End If
         Finally

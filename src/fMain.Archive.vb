@@ -64,57 +64,57 @@ Partial Public Class fMain
             getFields("Warehouse")
             ' C:\delete must already exist; a failed open is shown below. FileMode.Create
             ' overwrites the previous script.
-            Dim _StreamWriter As System.IO.StreamWriter = Nothing
+            Dim writer As System.IO.StreamWriter = Nothing
             Try
                 Dim fileStream As New System.IO.FileStream("C:\delete\" + sTyp + ".txt", System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite)
-                _StreamWriter = New System.IO.StreamWriter(fileStream)
-                _StreamWriter.WriteLine("USE [" + db + "]")
-                _StreamWriter.WriteLine("GO") : _StreamWriter.WriteLine()
+                writer = New System.IO.StreamWriter(fileStream)
+                writer.WriteLine("USE [" + db + "]")
+                writer.WriteLine("GO") : writer.WriteLine()
                 For Each dr1 In dsWTF.Tables("Tables").Rows
                     t = dr1.Item("table_name").ToString
-                    pk(0) = t : dr = Nothing : pk(1) = "EmisCode"
+                    pk(0) = t : pk(1) = "EmisCode"
                     ' Fields must have a two-column primary key, table name then field name. Only
                     ' tables holding EmisCode, ImportMonth and ImportYear get a statement.
                     dr = dsWTF.Tables("Fields").Rows.Find(pk)
                     If dr IsNot Nothing Then
-                        dr = Nothing : pk(1) = "ImportMonth"
+                        pk(1) = "ImportMonth"
                         dr = dsWTF.Tables("Fields").Rows.Find(pk)
                         If dr IsNot Nothing Then
-                            dr = Nothing : pk(1) = "ImportYear"
+                            pk(1) = "ImportYear"
                             dr = dsWTF.Tables("Fields").Rows.Find(pk)
                             If dr IsNot Nothing Then
                                 If sender.ToString = btnDelFrag.ToString Then
                                     ' Removes rows with no match in the latest-import view, plus
                                     ' every row whose ImportYear isn't 2016.
-                                    _StreamWriter.WriteLine("DELETE FROM T")
-                                    _StreamWriter.WriteLine(" FROM            [" + t + "] AS T LEFT OUTER JOIN")
-                                    _StreamWriter.WriteLine(" vw_LatestImportAllYears_NoDetail AS LIAN ON")
-                                    _StreamWriter.WriteLine(" T.EmisCode = LIAN.EMISCode AND T.ImportMonth = LIAN.ImportMonth AND T.ImportYear = LIAN.ImportYear")
-                                    _StreamWriter.WriteLine(" WHERE        (LIAN.EMISCode IS NULL) or T.ImportYear <> '2016'")
+                                    writer.WriteLine("DELETE FROM T")
+                                    writer.WriteLine(" FROM            [" + t + "] AS T LEFT OUTER JOIN")
+                                    writer.WriteLine(" vw_LatestImportAllYears_NoDetail AS LIAN ON")
+                                    writer.WriteLine(" T.EmisCode = LIAN.EMISCode AND T.ImportMonth = LIAN.ImportMonth AND T.ImportYear = LIAN.ImportYear")
+                                    writer.WriteLine(" WHERE        (LIAN.EMISCode IS NULL) or T.ImportYear <> '2016'")
                                 Else
                                     ' SELECT INTO creates the table, so the script fails for any
                                     ' table already present in the target database.
-                                    _StreamWriter.WriteLine("SELECT [TTT].* INTO [" + t + "]")
-                                    _StreamWriter.WriteLine(" FROM [FSSAMS].[CALDEMEX_EMIS_Warehouse].[dbo].[" + t + "] as [TTT]")
-                                    _StreamWriter.WriteLine(" INNER JOIN [FSSAMS].[CALDEMEX_EMIS_Warehouse].[dbo].[vw_LatestImportAllYears] as [vw_LIA] ON")
+                                    writer.WriteLine("SELECT [TTT].* INTO [" + t + "]")
+                                    writer.WriteLine(" FROM [FSSAMS].[CALDEMEX_EMIS_Warehouse].[dbo].[" + t + "] as [TTT]")
+                                    writer.WriteLine(" INNER JOIN [FSSAMS].[CALDEMEX_EMIS_Warehouse].[dbo].[vw_LatestImportAllYears] as [vw_LIA] ON")
                                     ' EmisCode matches the view's Computer column, not an EmisCode
                                     ' column.
-                                    _StreamWriter.WriteLine(" [TTT].EmisCode = [vw_LIA].Computer AND [TTT].ImportYear = [vw_LIA].ImportYear AND [TTT].ImportMonth = [vw_LIA].ImportMonth")
-                                    _StreamWriter.WriteLine(" WHERE ([vw_LIA].District5 = N'DC19')")
+                                    writer.WriteLine(" [TTT].EmisCode = [vw_LIA].Computer AND [TTT].ImportYear = [vw_LIA].ImportYear AND [TTT].ImportMonth = [vw_LIA].ImportMonth")
+                                    writer.WriteLine(" WHERE ([vw_LIA].District5 = N'DC19')")
                                 End If
                                 ' Each statement gets its own batch, so one failing table doesn't
                                 ' stop the others.
-                                _StreamWriter.WriteLine("GO") : _StreamWriter.WriteLine()
+                                writer.WriteLine("GO") : writer.WriteLine()
                             End If
                         End If
                     End If
                 Next
                 MessageBox.Show("Done!", "Ok", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
             Catch ex As Exception
-                MessageBox.Show(ex.Message.ToString, "Oeps!")
+                MessageBox.Show(ex.Message, "Oeps!")
             Finally
                 ' Closing the writer also closes the file stream.
-                If _StreamWriter IsNot Nothing Then _StreamWriter.Close() : _StreamWriter.Dispose()
+                If writer IsNot Nothing Then writer.Close() : writer.Dispose()
             End Try
         End If
     End Sub

@@ -126,12 +126,11 @@ Partial Public Class fMain
             MsgBox(ex.Message)
             upload.WriteErrorLog(ex.Message, SchoolEmis)
         Finally
-            ' Close errors are swallowed so they do not replace the message already shown. An
-            ' ADODB State of 1 is adStateOpen.
+            ' Close errors are swallowed so they do not replace the message already shown.
             Try
                 If upload.connToU.State = ConnectionState.Open Then upload.connToU.Close()
                 If upload.connAccOLE.State = ConnectionState.Open Then upload.connAccOLE.Close()
-                If upload.connAccADO.State = 1 Then upload.connAccADO.Close()
+                If upload.connAccADO.State = ADODB.ObjectStateEnum.adStateOpen Then upload.connAccADO.Close()
             Catch : End Try
         End Try
     End Sub
@@ -202,8 +201,8 @@ Partial Public Class fMain
             Dim ctr As Integer = 0
             Dim success As Boolean = False
 
-            Dim tables As New DataTable
-            Dim columns As New DataTable
+            Dim tables As DataTable
+            Dim columns As DataTable
 
             ' The fourth restriction, TABLE_TYPE = "TABLE", limits the list to user tables,
             ' leaving out views and system tables.
@@ -259,9 +258,8 @@ Partial Public Class fMain
             While i < tables.Rows.Count
                 sStrip1.Refresh()
                 stable = tables.Rows(i)("Table_Name")
-                success = IIf(ExcludeTable(stable) = False, True, False)
+                success = Not ExcludeTable(stable)
                 If success Then
-                    checknewcreatedtable = False
                     SQLTable(stable)
                     Dim dr() As DataRow = columns.Select("TABLE_NAME='" & stable & "'")
                     sStrip1.Refresh()
@@ -386,8 +384,7 @@ Partial Public Class fMain
 
         Try
             comm.Connection = connTo
-            ' A State of 1 is ConnectionState.Open.
-            If connTo.State <> 1 Then connTo.Open()
+            If connTo.State <> ConnectionState.Open Then connTo.Open()
 
             tableNames(0) = "WarehouseImportLog"
             tableSQL(0) = modSQL.create_ImportLog

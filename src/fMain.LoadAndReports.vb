@@ -14,7 +14,7 @@ Partial Public Class fMain
 
 #End Region
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub fMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lVersion.Text = Login.lVersion.Text
         lblReport.Text = "Sample"
         ' This assumes ddbMonth holds the twelve months in calendar order.
@@ -292,7 +292,6 @@ Partial Public Class fMain
                     connTo.Open()
                 End If
                 sqlcmds.ExecuteNonQuery()
-                checknewcreatedtable = True
 
                 ' The new table is empty, so this fill gives only its column layout.
                 sqlcmds.CommandText = "select * from [" & s_tablename & "]"
@@ -315,30 +314,29 @@ Partial Public Class fMain
             If connFrom.State <> ConnectionState.Closed Then
                 connFrom.Close()
             End If
-            recordc = 1
             OpenFile1.Filter = "Access Application(*.mdb)|*.mdb"
             OpenFile1.ShowDialog()
-            a = OpenFile1.FileName()
+            dbFilePath = OpenFile1.FileName()
             ' The ShowDialog result is not checked. Only a FileName equal to "OpenFileDialog1"
             ' counts as no selection.
-            If a = "OpenFileDialog1" Then
+            If dbFilePath = "OpenFileDialog1" Then
                 MsgBox("You have to select a database to import", MsgBoxStyle.Information, "CALDEMEX Warehouse")
                 Exit Sub
             Else
-                lblPath.Text = a
-                connFrom.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & a & ";Jet OLEDB:Database Password=" & vPwd & ";"
+                lblPath.Text = dbFilePath
+                connFrom.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dbFilePath & ";Jet OLEDB:Database Password=" & vPwd & ";"
                 Try
                     connFrom.Open()
                 Catch ex As Exception
                     ' One retry is made after passwordSwitch(vPwd). A second failure goes to the
                     ' outer handler.
                     passwordSwitch(vPwd)
-                    connFrom.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & a & ";Jet OLEDB:Database Password=" & vPwd & ";"
+                    connFrom.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dbFilePath & ";Jet OLEDB:Database Password=" & vPwd & ";"
                     connFrom.Open()
                 End Try
 
-                Dim dt As New DataTable
-                Dim rowCount As DataRow
+                Dim dt As DataTable
+                Dim row As DataRow
 
                 ' The fourth restriction limits the list to entries of type "TABLE".
                 dt = connFrom.GetSchema(OleDbMetaDataCollectionNames.Tables, New String() {Nothing, Nothing, Nothing, "TABLE"})
@@ -348,10 +346,10 @@ Partial Public Class fMain
                 ' Index 0 is the "Select All Tables" entry, so real tables start at index 1.
                 lstTables.Items.Add("Select All Tables")
 
-                For Each rowCount In dt.Rows
+                For Each row In dt.Rows
                     ' Any name containing "MSys" is left out of the list.
-                    If Not rowCount("Table_Name").ToString.Contains("MSys") Then
-                        lstTables.Items.Add(rowCount("Table_Name").ToString)
+                    If Not row("Table_Name").ToString.Contains("MSys") Then
+                        lstTables.Items.Add(row("Table_Name").ToString)
                     End If
                 Next
 
@@ -389,7 +387,7 @@ Partial Public Class fMain
                     Label2.Text = ds.Tables("GSI").Rows(0)(0) & ": " & ds.Tables("GSI").Rows(0)(1)
                 Else
                     Label2.Text = ""
-                    Label2.Text = Path.GetFileNameWithoutExtension(a) & "'s database is empty. "
+                    Label2.Text = Path.GetFileNameWithoutExtension(dbFilePath) & "'s database is empty. "
                 End If
 
             End If

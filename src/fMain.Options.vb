@@ -142,7 +142,7 @@ Partial Public Class fMain
     ''' Checking sets rbFS, whose handler sets cbFreestate again with no further event. Unchecking
     ''' sets rbOther, whose handler clears and hides the three procedure boxes.
     ''' </summary>
-    Private Sub cbLorladex_CheckedChanged(sender As Object, e As EventArgs) Handles cbFreestate.CheckedChanged
+    Private Sub cbFreestate_CheckedChanged(sender As Object, e As EventArgs) Handles cbFreestate.CheckedChanged
         If cbFreestate.Checked Then
             rbFS.Checked = True
             cbFMail.Enabled = True
@@ -396,50 +396,50 @@ Partial Public Class fMain
     End Sub
 
     Private Sub lblDir_MouseEnter(sender As System.Object, e As System.EventArgs) Handles lblDir1.MouseEnter, lblDir2.MouseEnter, lblDir3.MouseEnter, lblDir4.MouseEnter, lblDir5.MouseEnter
-        Dim i As Label = CType(sender, Label)
+        Dim lbl As Label = CType(sender, Label)
         ' "None" in any letter case marks an empty slot; such labels get no link styling or click
         ' action.
-        If i.Text.ToLower <> "none" Then
+        If lbl.Text.ToLower <> "none" Then
             Try
-                i.ForeColor = Color.Blue
-                i.Font = lnkFontEnter
-                i.Cursor = Cursors.Hand
+                lbl.ForeColor = Color.Blue
+                lbl.Font = lnkFontEnter
+                lbl.Cursor = Cursors.Hand
             Catch
             End Try
         End If
     End Sub
 
     Private Sub lblDir_MouseLeave(sender As System.Object, e As System.EventArgs) Handles lblDir1.MouseLeave, lblDir2.MouseLeave, lblDir3.MouseLeave, lblDir4.MouseLeave, lblDir5.MouseLeave
-        Dim i As Label = CType(sender, Label)
-        If i.Text.ToLower <> "none" Then
+        Dim lbl As Label = CType(sender, Label)
+        If lbl.Text.ToLower <> "none" Then
             Try
-                i.ForeColor = Color.Black
-                i.Font = lnkFontLeave
-                i.Cursor = Cursors.Arrow
+                lbl.ForeColor = Color.Black
+                lbl.Font = lnkFontLeave
+                lbl.Cursor = Cursors.Arrow
             Catch
             End Try
         End If
     End Sub
 
     Private Sub lblDir_Click(sender As System.Object, e As System.EventArgs) Handles lblDir1.Click, lblDir2.Click, lblDir3.Click, lblDir4.Click, lblDir5.Click
-        Dim i As Label = CType(sender, Label)
-        If i.Text.ToLower <> "none" Then
+        Dim lbl As Label = CType(sender, Label)
+        If lbl.Text.ToLower <> "none" Then
             Try
                 ' Errors while opening the folder are ignored.
-                System.Diagnostics.Process.Start("explorer.exe", i.Text.TrimEnd("\"c))
+                System.Diagnostics.Process.Start("explorer.exe", lbl.Text.TrimEnd("\"c))
             Catch
             End Try
         End If
     End Sub
 
     Private Sub lblDir_MouseDown(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles lblDir1.MouseDown, lblDir2.MouseDown, lblDir3.MouseDown, lblDir4.MouseDown, lblDir5.MouseDown
-        Dim i As Label = CType(sender, Label)
-        If i.Text.ToLower <> "none" Then i.ForeColor = Color.OrangeRed
+        Dim lbl As Label = CType(sender, Label)
+        If lbl.Text.ToLower <> "none" Then lbl.ForeColor = Color.OrangeRed
     End Sub
 
     Private Sub lblDir_MouseUp(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles lblDir1.MouseUp, lblDir2.MouseUp, lblDir3.MouseUp, lblDir4.MouseUp, lblDir5.MouseUp
-        Dim i As Label = CType(sender, Label)
-        If i.Text.ToLower <> "none" Then i.ForeColor = Color.Blue
+        Dim lbl As Label = CType(sender, Label)
+        If lbl.Text.ToLower <> "none" Then lbl.ForeColor = Color.Blue
     End Sub
 
     Public Sub applySettings()
@@ -608,11 +608,11 @@ Partial Public Class fMain
                         Dim subkeyName As String
                         For Each subkeyName In key.GetSubKeyNames()
                             If key.OpenSubKey(subkeyName).GetValue("DisplayName") = "ErrorsOmissionsSubmissions" Then
-                                Dim environmentName As String = key.OpenSubKey(subkeyName).GetValue("DisplayVersion")
+                                Dim displayVersion As String = key.OpenSubKey(subkeyName).GetValue("DisplayVersion")
                                 ' Dots are removed and the rest is read as an integer, e.g.
                                 ' "2.0.4" gives 204. A non-numeric version throws, and the handler
                                 ' below clears the box.
-                                Dim version = CInt(Replace(environmentName, ".", ""))
+                                Dim version = CInt(Replace(displayVersion, ".", ""))
                                 ' A matching entry below 204 ends the search and leads to the
                                 ' version message.
                                 If version < 204 Then
@@ -640,20 +640,20 @@ Partial Public Class fMain
                 End If
             End If
         Catch ex As Exception
-            MessageBox.Show(ex.Message.ToString, "Errors and Omissions Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
+            MessageBox.Show(ex.Message, "Errors and Omissions Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
             cbEO.Checked = False
         End Try
     End Sub
 
     Private Sub cbDelData_CheckedChanged(sender As Object, e As EventArgs) Handles cbArchDelData.CheckedChanged
         If cbArchDelData.Checked Then
-            Dim strResult As Integer = MessageBox.Show("This will delete the old data in your Warehouse without Archiving!" & vbNewLine & vbNewLine & _
+            Dim result As DialogResult = MessageBox.Show("This will delete the old data in your Warehouse without Archiving!" & vbNewLine & vbNewLine & _
                                          "Are your sure you want to disable Archiving?", "WARNING", MessageBoxButtons.YesNo, _
                                          MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2)
 
-            ' 6 is DialogResult.Yes. Setting True again raises no event; setting False re-enters
-            ' with the box unchecked, so there is no second prompt.
-            If strResult = 6 Then
+            ' Setting True again raises no event; setting False re-enters with the box unchecked,
+            ' so there is no second prompt.
+            If result = DialogResult.Yes Then
                 cbArchDelData.Checked = True
             Else
                 cbArchDelData.Checked = False

@@ -66,7 +66,6 @@ Partial Public Class fMain
     End Sub
     Private Function DirMonth() As Boolean
         Dim tMon As String = ""
-        Dim dcYear As String = ""
         Try
             For Each mDir In lstDirs
                 ' Once both month and year are known missing, later directories are not checked.

@@ -76,21 +76,8 @@ Partial Public Class fMain
     ''' releases the components container, so whoever opens this connection has to close it.
     ''' </summary>
     Dim connFrom As New OleDb.OleDbConnection
-    Dim a As String
-    Dim recordc As Integer
-    Dim lpasswords As String
-    Dim lempid As String
-    Dim lname As String
-    Dim lsurname As String
-    Dim lsectioncode As String
-    Dim ldescription As String
-    Dim lrole As Integer
-
-
-    Dim learnercounter As Integer = 0
-    Dim zy As Integer
+    Dim dbFilePath As String
     Dim ReportB As Boolean = False
-    Dim checknewcreatedtable As Boolean = False
     Dim settingsApplied As Boolean = False
 
     ''' <summary>
