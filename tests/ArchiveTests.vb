@@ -1,4 +1,4 @@
-''' <summary>M6 Update the archive's tables and columns, M7 Archive all data (or delete without archiving).</summary>
+''' <summary>Update the archive's tables and columns, Archive all data (or delete without archiving).</summary>
 Public Class ArchiveTests
     Private Shared Function Col(d As String, sql As String) As String()
         Return Db.Table(d, sql).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToArray

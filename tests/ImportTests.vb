@@ -1,4 +1,4 @@
-''' <summary>M1 Transfer Data and M5 Create Procedures, on warehouses the program makes (Add Tables: Dynamic, Create Procedures).</summary>
+''' <summary>Transfer Data and Create Procedures, on warehouses the program makes (Add Tables: Dynamic, Create Procedures).</summary>
 Public Class ImportTests
     Friend Const Emis As String = "500123456", Done As String = "Database Transfer: Transfer is done"
     Friend Const Attendance As String = "CREATE TABLE AbsenteeStatistics (Id INTEGER, WeekId DATETIME, Grade TEXT(5), Class TEXT(5), Gender TEXT(1), TotalAbsent INTEGER, " &

@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports System.Reflection
 Imports CaltaTra.My.MyProject
 
-''' <summary>M3 Export, M8 Delete Fragmented Data, M10 Print Logs, M12 Exit.</summary>
+''' <summary>Export, Delete Fragmented Data, Print Logs, Exit.</summary>
 Public Class LogTests
     Private Shared ReadOnly Myself As String = Security.Principal.WindowsIdentity.GetCurrent.Name
     Private Shared wh As String

@@ -7,7 +7,7 @@ Public Class SetupTests
     ' finds the new archive's collation unreadable and so reported as a mismatch.
     <Theory, InlineData(DialogResult.Yes, 5500), InlineData(DialogResult.Yes, 0), InlineData(DialogResult.No, 0)>
     Public Sub AnArchiveThatCannotBeOpenedIsCreatedOnYesAndTheSignInRetried(answer As DialogResult, readMs As Integer)
-        Dim wh = Db.NewWarehouse("L3W"), arch = "L3A" & DateTime.Now.ToString("HHmmssfff")
+        Dim wh = Db.NewWarehouse("NewArcW"), arch = "NewArcA" & DateTime.Now.ToString("HHmmssfff")
         UI.AnswerDelay = readMs
         Try
             Db.SignIn(wh, archive:=arch, answers:={answer})
@@ -97,12 +97,12 @@ Public Class SetupTests
 
     <Theory, InlineData(True), InlineData(False)>
     Public Sub ReportsListThisMonthsSchoolsAndTheirCurrentLearners(learnersFirst As Boolean)
-        Dim wh = Db.NewWarehouse("M2W")
+        Dim wh = Db.NewWarehouse("RepW")
         Db.Exec(wh, "CREATE TABLE General_Info (EmisCode varchar(9), SchoolName nvarchar(100), District nvarchar(50), ImportDate smalldatetime, ImportYear nvarchar(4), ImportMonth int)" &
                 " CREATE TABLE Learner_Info (EmisCode varchar(9), LearnerId int, Status nvarchar(1), ImportYear nvarchar(4), ImportMonth int)")
         Db.Exec(wh, "INSERT INTO General_Info VALUES ('100', 'Beta High', 'East', '2025-03-04', '2025', 3), ('100', 'Beta High', 'East', '2025-02-04', '2025', 2), ('200', 'Alpha Primary', 'West', '2025-03-05', '2025', 3), ('300', 'Gamma', 'West', '2025-02-05', '2025', 2)" &
                 " INSERT INTO Learner_Info VALUES ('100', 1, 'C', '2025', 3), ('100', 2, 'C', '2025', 3), ('100', 3, 'L', '2025', 3), ('100', 6, 'C', '2025', 2), ('200', 4, 'C', '2025', 3), ('300', 5, 'C', '2025', 2)")
-        Dim mdb = School.Make(Path.Combine(School.TempDir("m2"), "school.mdb"), "500100300", "Other School")
+        Dim mdb = School.Make(Path.Combine(School.TempDir("reports"), "school.mdb"), "500100300", "Other School")
         Db.SignIn(wh)
         UI.OnDialog = AddressOf UI.CancelFileDialogs
         UI.Run(Sub()
@@ -141,9 +141,9 @@ Public Class SetupTests
 
     <Fact>
     Public Sub AddTablesDynamicAddsSupportLogAndEveryMissingTableAndColumn()
-        Dim wh = Db.NewWarehouse("M4W"), arch = Db.NewDatabase("M4A")
+        Dim wh = Db.NewWarehouse("AddW"), arch = Db.NewDatabase("AddA")
         Db.Exec(wh, "CREATE TABLE Learner_Info (EmisCode varchar(9) NOT NULL, ImportDate smalldatetime, ImportYear nvarchar(4) NOT NULL, ImportMonth int NOT NULL, ID int, Surname nvarchar(20))")
-        Dim mdb = School.Make(Path.Combine(School.TempDir("m4"), "school.mdb"), "500100200", "Hill School",
+        Dim mdb = School.Make(Path.Combine(School.TempDir("addtables"), "school.mdb"), "500100200", "Hill School",
             "CREATE TABLE Educators (ID COUNTER, Surname TEXT(40), Notes MEMO, Active YESNO, Salary CURRENCY, Rating SINGLE, Score DOUBLE, Grade BYTE, Kids SHORT, Amount DECIMAL, Photo OLEOBJECT, Joined DATETIME);" &
             "CREATE TABLE Tie_Stats (x INTEGER); CREATE TABLE Grades_Old_2019 (x INTEGER); CREATE TABLE TransactionFiles (x INTEGER);")
         Db.SignIn(wh, archive:=arch)

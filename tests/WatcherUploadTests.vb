@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports CaltaTra.My.MyProject
 Imports CaltaTra.modWatcher
 
-' Watcher uploads (M9d), mails (M9e), replication pause (M9f), Stop and its report (M9h).
+' Watcher uploads, mails, replication pause, Stop and its report.
 Public Class WatcherUploadTests
     Implements IDisposable
     ' Upload period: last month, never December (December needs the promotions table).

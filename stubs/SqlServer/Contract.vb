@@ -75,7 +75,7 @@ Public Interface ISession
     Sub Close()
 End Interface
 
-' Engine notes (additive): Engine.Configure reads --pg "<Npgsql connection string>" (or SQLSTUB_PG;
+' Engine notes: Engine.Configure reads --pg "<Npgsql connection string>" (or SQLSTUB_PG;
 ' default Host=127.0.0.1;Username=sqlstub;Password=sqlstub;Database=sqlstub, created when missing),
 ' --login name:password, repeatable (or SQLSTUB_LOGINS=name:pw,...; default sa:sa) and --data <data.sql>
 ' (or SQLSTUB_DATA; else data.sql found beside the program or in a parent folder).
