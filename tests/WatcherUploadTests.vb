@@ -112,7 +112,7 @@ Public Class WatcherUploadTests
         Seed(arch, "411111111", -1) ' archived before: replaced, not doubled
         Mdb(dir, "411111111") : Mdb(dir, "12345") : Mdb(dir, "433333333", Bad)
         Start(dir, 3, arc:=True, lock:=True, over:=False, older:=False)
-        WaitFor(Function() C("lvUploaded").Items.Count = 3 AndAlso theUThreads.All(Function(t) t Is Nothing OrElse Not t.IsAlive), 90) ' the program's own timers; an ended thread has written its log row
+        WaitFor(Function() C("lvUploaded").Items.Count = 3 AndAlso theUThreads.All(AddressOf F().tAvail), 90) ' the program's own timers; an ended thread has written its log row
         Assert.Equal({"Uploaded", "UploadedPreviously", "UploadErrors"}, Where(dir, "411111111", "12345", "433333333"))
         Assert.Equal({"12345:False:False", "411111111:True:True", "433333333:False:False"}, Db.Table(wh, "SELECT EmisCode, Uploaded, Archived FROM WarehouseWatcherLog ORDER BY EmisCode").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)))
         Assert.Equal({Mon.AddMonths(-1).Month, Mon.Month}, {Db.Scalar(arch, gi), Db.Scalar(wh, gi)})
@@ -148,7 +148,7 @@ Public Class WatcherUploadTests
         End Sub)
         WaitFor(Function()
             If Busy() = 0 Then Tick("Upload")
-            Return C("lvUploaded").Items.Count = 3 AndAlso theUThreads.All(Function(t) t Is Nothing OrElse Not t.IsAlive) ' an ended thread has written its log row
+            Return C("lvUploaded").Items.Count = 3 AndAlso theUThreads.All(AddressOf F().tAvail) ' an ended thread has written its log row
         End Function, 60)
         Assert.Equal({If(over, "Uploaded", "UploadedPreviously"), If(older, "Uploaded", "UploadedPreviously"), "UploadErrors"}, Where(dir, "421111111", "422222222", "423333333"))
         Assert.Equal(If(over, "School 421111111", "Old"), Db.Scalar(wh, "SELECT SchoolName FROM General_Info WHERE EmisCode = '421111111' AND ImportMonth = @p0", Mon.Month))
